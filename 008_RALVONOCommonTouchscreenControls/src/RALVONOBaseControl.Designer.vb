@@ -1,0 +1,22 @@
+Partial Class RALVONOBaseControl
+	Inherits System.Windows.Forms.UserControl
+
+	Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+		If disposing Then
+			If Not (components Is Nothing) Then
+				components.Dispose()
+			End If
+
+			TidyUp()
+
+		End If
+		MyBase.Dispose(disposing)
+	End Sub
+
+	Private components As System.ComponentModel.IContainer
+
+	<System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+		components = New System.ComponentModel.Container()
+	End Sub
+
+End Class

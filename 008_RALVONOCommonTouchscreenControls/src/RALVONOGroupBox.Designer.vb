@@ -1,0 +1,30 @@
+Partial Class RALVONOGroupBox
+    Inherits GroupBox
+
+    'Control overrides dispose to clean up the component list.
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            If Not (components Is Nothing) Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        '
+        'RALVONOGroupBox
+        '
+        Me.BackColor = (New System.Windows.Forms.AmbientProperties).BackColor
+        Me.Font = New System.Drawing.Font("Lucida Sans Unicode", 12, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ForeColor = System.Drawing.SystemColors.Menu
+
+    End Sub
+
+End Class

@@ -1,0 +1,116 @@
+Imports System.IO
+Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
+Imports RALVONO.Common.Core
+
+
+''' <summary>
+''' The fixed Guid is the COM identity the host creates this class by, so it must not change.
+''' </summary>
+<ComVisible(True), Guid("75BE6568-C79C-40DD-9545-029F0ADA425E")> _
+Public Class TaskRecordingEditorInterfaceObject
+    Inherits TaskModuleInterfaceObject
+
+#Region "Private Members"
+
+	Private m_Dialog As frmTaskRecordingEditor
+
+#End Region	' Private Members
+
+#Region "Constructors and Destructors"
+
+	'------------------------------------------------------------
+	Public Sub New()
+
+		MyBase.New()
+
+	End Sub
+
+#End Region	' Constructors
+
+
+    Protected Overrides Function GetHandle() As UInteger
+
+        ' Zero means no dialog exists yet.
+        Dim Handle As UInteger = Convert.ToUInt32(0)
+
+        If m_Dialog IsNot Nothing Then
+            ' Convert.ToUInt32 throws OverflowException if the handle value does not fit in 32
+            ' bits.
+            Handle = Convert.ToUInt32(m_Dialog.Handle.ToInt64())
+        End If
+
+        Return Handle
+
+    End Function
+
+    Protected Overrides Function GetPresentationType() As TaskModuleInterface.PresentationType
+        Return TaskModuleInterface.PresentationType.Screen
+    End Function
+
+	'------------------------------------------------------------
+	Protected Overrides Sub CreateTaskModuleIfNotCreated()
+
+		If m_Dialog Is Nothing Then
+			m_Dialog = New frmTaskRecordingEditor
+			m_Dialog.InterfaceObject = Me
+		End If
+
+	End Sub
+
+	'------------------------------------------------------------
+	Protected Overrides Sub StartTaskRecordingEditor()
+
+		Try
+
+            CreateTaskModuleIfNotCreated()
+
+			' The dialog is disposed when this block ends, whether Go returns or throws.
+			Using m_Dialog
+
+				LoadCurrentTaskRecordingFromHost()
+
+				Dim DialogResult As DialogResult = m_Dialog.Go(New Win32Window(ParentWindowHandle))
+
+				If DialogResult = DialogResult.OK Then
+					' the task module has finished normally
+
+
+				Else
+					' the task module has finished prematurely
+
+				End If
+
+			End Using
+
+		Catch Ex As Exception
+
+			' The message is kept for the host before the exception is passed on.
+			ErrorString = Ex.Message
+			Throw Ex
+
+		End Try
+
+	End Sub
+
+	'------------------------------------------------------------
+	Protected Overrides Sub LoadTaskRecordingFromStream(ByVal i_TaskRecordingID As Guid, _
+														ByVal o_Stream As System.IO.Stream)
+
+		m_Dialog.ClearTaskRecording()
+
+		CommonProcessing.SetBusyCursor()
+		' Finally restores the cursor even when loading throws.
+		Try
+
+			m_Dialog.LoadTaskRecordingFromStream(o_Stream)
+
+		Finally
+
+			CommonProcessing.HideBusyCursor()
+
+		End Try
+
+	End Sub
+
+End Class
