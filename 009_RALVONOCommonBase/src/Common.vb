@@ -494,8 +494,15 @@ Public Class Common
 #Region "Logging"
 
   Public Shared Sub WriteStringToDebugLogFile(ByVal i_Value As String)
-    ' Appends to Debug.log at the root of the system drive. The caller needs write access there.
-    Dim str As String = System.IO.Path.Combine(System.IO.Path.GetPathRoot(Environment.SystemDirectory), "Debug.log")
+    ' Appends to Debug.log at the root of the system drive, or in the temp folder where there is
+    ' no system folder (Mono). The caller needs write access there.
+    Dim l_Folder As String = Environment.SystemDirectory
+    If l_Folder = String.Empty Then
+      l_Folder = System.IO.Path.GetTempPath()
+    Else
+      l_Folder = System.IO.Path.GetPathRoot(l_Folder)
+    End If
+    Dim str As String = System.IO.Path.Combine(l_Folder, "Debug.log")
     Dim sw As New StreamWriter(str, True)
     sw.WriteLine(Now.ToString & ": " & i_Value)
     sw.Flush()
@@ -535,6 +542,8 @@ Public Class Common
   End Sub
 
   Public Shared Sub PCM(Optional ByVal i_Message As String = "")
+    'Logs the caller's file, line and method, two frames up from PrintCurrentMethodBaseMethod
+    PrintCurrentMethodBaseMethod(String.Empty, i_Message, True)
   End Sub
 
 #End Region

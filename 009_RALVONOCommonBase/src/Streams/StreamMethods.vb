@@ -50,6 +50,13 @@ Namespace Streams
             i_Stream.Seek(-16, SeekOrigin.Current)
         End Sub
 
+        Public Shared Sub StreamLoad_GUID(ByVal i_Stream As Stream, ByRef o_Value As Guid)
+            Dim l_Buffer(15) As Byte
+
+            StreamLoad_Block(i_Stream, l_Buffer, 16)
+            o_Value = New Guid(l_Buffer)
+        End Sub
+
         Public Shared Sub StreamSave_GUID(ByVal i_Stream As Stream, ByVal i_Value As Guid)
             StreamSave_Block(i_Stream, i_Value.ToByteArray, 16)
         End Sub
@@ -289,6 +296,18 @@ Namespace Streams
                 i_Value = CDate(Nothing)
             Else
                 i_Value = Date.FromOADate(l_Double)
+            End If
+        End Sub
+
+        'Legacy file headers hold a date as a Windows FILETIME (UTC), 0 for no date.
+        Public Shared Sub StreamLoad_DateTime_Legacy(ByVal i_Stream As Stream, ByRef i_Value As Date)
+            Dim l_FileTime As Long
+
+            StreamLoad_Long(i_Stream, l_FileTime)
+            If l_FileTime = 0 Then
+                i_Value = CDate(Nothing)
+            Else
+                i_Value = Date.FromFileTimeUtc(l_FileTime)
             End If
         End Sub
 
