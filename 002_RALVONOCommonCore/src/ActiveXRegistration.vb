@@ -55,13 +55,13 @@ Public Class ActiveXRegistration
 
         Try
             Select Case i_ModuleType
-                Case enmActiveXRegistrationModuleType.enmActiveXRegistrationModuleType_Com
+                Case enmActiveXRegistrationModuleType.COM
                     If Path.GetExtension(i_FileName).ToLower = ".dll" Then
                         RegisterDLL(i_FileName)
                     Else
                         RegisterEXE(i_FileName)
                     End If
-                Case enmActiveXRegistrationModuleType.enmActiveXRegistrationModuleType_DotNetControl
+                Case enmActiveXRegistrationModuleType.DotNet
                     RegisterAssemblyWithShell(i_FileName)
             End Select
         Catch ex As Exception
@@ -79,13 +79,13 @@ Public Class ActiveXRegistration
                                 ByVal i_ModuleType As enmActiveXRegistrationModuleType)
 
         Select Case i_ModuleType
-            Case enmActiveXRegistrationModuleType.enmActiveXRegistrationModuleType_Com
+            Case enmActiveXRegistrationModuleType.COM
                 If Path.GetExtension(i_FileName).ToLower = ".dll" Then
                     UnRegisterDLL(i_FileName)
                 Else
                     UnRegisterEXE(i_FileName)
                 End If
-            Case enmActiveXRegistrationModuleType.enmActiveXRegistrationModuleType_DotNetControl
+            Case enmActiveXRegistrationModuleType.DotNet
                 UnRegisterAssemblyWithShell(i_FileName)
         End Select
 
@@ -283,9 +283,8 @@ Public Class ActiveXRegistration
                 ''get atomic return code of thread's execution
                 GetExitCodeThread(threadhandle, processresult)
 
-                ''if a program has two threads and one calls exit this call
-                ''terminates both theads
-                ExitThread(processresult)
+                ''end the worker thread that has not finished
+                TerminateThread(threadhandle, processresult)
 
                 Throw New ApplicationException( _
                     "Timeout waiting for library '" & i_FileName & "'.")

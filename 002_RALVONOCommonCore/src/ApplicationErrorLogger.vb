@@ -38,7 +38,7 @@ Public Class ApplicationErrorLogger
                     ' Fatal exceptions are logged with an empty target site.
                     sTargetSite = String.Empty
 
-                    Call Base.Common.CreateApplicationEventMessage( _
+                    Call Common.CreateApplicationEventMessage( _
                         EventLogEntryType.Error, _
                         1, _
                         3003, _
@@ -72,7 +72,7 @@ Public Class ApplicationErrorLogger
                                 "")
                     End Select
 
-                    Call Base.Common.CreateApplicationEventMessage( _
+                    Call Common.CreateApplicationEventMessage( _
                         oEventLogEntryType, _
                         2, _
                         3004, _
@@ -104,7 +104,7 @@ Public Class ApplicationErrorLogger
                         sExceptionStackTrace = "Unknown"
                     End Try
 
-                    Call Base.Common.CreateApplicationEventMessage( _
+                    Call Common.CreateApplicationEventMessage( _
                         EventLogEntryType.Error, _
                         1, _
                         3003, _

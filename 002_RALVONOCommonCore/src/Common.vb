@@ -719,7 +719,8 @@ Partial Public Class Common
     ''' <param name="Control"></param>
     ''' <remarks></remarks>
     Public Shared Sub ClearErrors(ByVal ErrorProvider As ErrorProvider, ByVal Control As Control)
-        For Each lVCntrl As Control In Control.Controls
+        'A copy of the list: Mono's ErrorProvider adds an error window to the parent's controls
+        For Each lVCntrl As Control In Control.Controls.Cast(Of Control).ToArray()
             ClearErrors(ErrorProvider, lVCntrl)
             ErrorProvider.SetError(lVCntrl, "")
         Next
@@ -1337,7 +1338,7 @@ Partial Public Class Common
     ''' <remarks></remarks>
     Public Shared Function CalculateWidthOfContents(ByVal i_Control As Control) As Integer
         Dim l_Rectangle As Rectangle
-        If CalculateContainingRectOfVisibleControls(i_Control.Controls, l_Rectangle) Then
+        If CalculateEnclosingRectangle(i_Control.Controls, l_Rectangle) Then
             Return l_Rectangle.Width
         End If
         Return 0
@@ -1351,7 +1352,7 @@ Partial Public Class Common
     ''' <remarks></remarks>
     Public Shared Function CalculateHeightOfContents(ByVal i_Control As Control) As Integer
         Dim l_Rectangle As Rectangle
-        If CalculateContainingRectOfVisibleControls(i_Control.Controls, l_Rectangle) Then
+        If CalculateEnclosingRectangle(i_Control.Controls, l_Rectangle) Then
             Return l_Rectangle.Height
         End If
         Return 0

@@ -131,7 +131,7 @@ Public Class SQLBuilder
         ' A zero GUID is written as IS NULL rather than compared, so the zero value stands for
         ' a missing ID; any other value is compared against the quoted GUID.
         If i_ID <> RALVONO.Common.Base.Common.ZeroGUID() Then
-            Append(i_Parameter & "=" & RALVONO.Common.Base.Common.PrepareGUIDForDB(i_ID, RALVONO.Common.Base.Common.enmPrepareGUIDForDB.WithQuotes))
+            Append(i_Parameter & "=" & RALVONO.Common.Base.Common.PrepareGUIDForDB(i_ID, RALVONO.Common.Base.Common.enmPrepareGUIDForDB.Zero))
         Else
             Append(i_Parameter & " IS NULL")
         End If

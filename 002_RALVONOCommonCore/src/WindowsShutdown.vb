@@ -15,8 +15,6 @@ Public Class WindowsShutdown
     Private Const EWX_FORCE As Integer = 4
     Private Const EWX_POWEROFF As Integer = 8
 
-    Private Declare Function SetSuspendState Lib "powrprof" (ByVal Hibernate As Integer, ByVal ForceCritical As Integer, ByVal DisableWakeEvent As Integer) As Integer
-
     Public Enum ShutdownOptions As Integer
         Hibernate = 1
         Logoff = 2
@@ -73,7 +71,7 @@ Public Class WindowsShutdown
         ' Hibernate picks hibernation over sleep, force is passed as the second flag, and wake
         ' events are never disabled since the third argument is always 0. A zero return means
         ' failure.
-        If SetSuspendState(ConvertBooleanToInteger(i_Hibernate), ConvertBooleanToInteger(i_Force), 0) = 0 Then
+        If RALVONO.Common.Base.Win32.SetSuspendState(ConvertBooleanToInteger(i_Hibernate), ConvertBooleanToInteger(i_Force), 0) = 0 Then
             Throw New ApplicationException("SetSuspendState returned error: " & RALVONO.Common.Base.Common.GetLastErrorMessage())
         End If
     End Sub

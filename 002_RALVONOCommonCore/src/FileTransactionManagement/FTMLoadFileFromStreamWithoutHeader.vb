@@ -83,7 +83,7 @@ Namespace FileTransactionManagement
 
         Public Overrides Sub Rollback()
             m_FileTransactionManager.DebugFTM("FTMLoadFileFromStreamWithoutHeader - Rollback: Deleting '" & m_FolderAndFileName & "'")
-            Common.Base.Common.SetFileReadWrite(m_FolderAndFileName)
+            Base.Common.SetFileReadWrite(m_FolderAndFileName)
             System.IO.File.Delete(m_FolderAndFileName)
         End Sub
 

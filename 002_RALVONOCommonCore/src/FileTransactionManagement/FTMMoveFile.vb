@@ -46,12 +46,12 @@ Namespace FileTransactionManagement
         Public Overrides Sub Rollback()
             If System.IO.File.Exists(m_FromFolderAndFileName) Then
                 m_FileTransactionManager.DebugFTM("FTMMoveFile - Rollback: Deleting '" & m_FromFolderAndFileName & "'")
-                Common.Base.Common.SetFileReadWrite(m_FromFolderAndFileName)
+                Base.Common.SetFileReadWrite(m_FromFolderAndFileName)
                 System.IO.File.Delete(m_FromFolderAndFileName)
             End If
             If System.IO.File.Exists(m_ToFolderAndFileName) Then
                 m_FileTransactionManager.DebugFTM("FTMMoveFile - Rollback: Moving '" & m_ToFolderAndFileName & "' to '" & m_FromFolderAndFileName & "'")
-                Common.Base.Common.SetFileReadWrite(m_ToFolderAndFileName)
+                Base.Common.SetFileReadWrite(m_ToFolderAndFileName)
                 System.IO.File.Move(m_ToFolderAndFileName, m_FromFolderAndFileName)
             End If
         End Sub

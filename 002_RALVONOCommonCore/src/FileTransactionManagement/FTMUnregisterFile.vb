@@ -7,11 +7,11 @@ Namespace FileTransactionManagement
 
         Private m_FileTransactionManager As FileTransactionManager
         Private m_FileName As String
-        Private m_ModuleType As Common.Base.enmActiveXRegistrationModuleType
+        Private m_ModuleType As Base.enmActiveXRegistrationModuleType
 
         Public Sub New(ByVal i_FileTransactionManager As FileTransactionManager, _
                        ByVal i_FolderAndFileName As String, _
-                       ByVal i_ModuleType As Common.Base.enmActiveXRegistrationModuleType)
+                       ByVal i_ModuleType As Base.enmActiveXRegistrationModuleType)
             MyBase.New(cvProgressLength, String.Format(TextTranslation.FTM_UnregisteringFile, System.IO.Path.GetFileName(i_FolderAndFileName)))
 
             m_FileTransactionManager = i_FileTransactionManager
