@@ -95,7 +95,7 @@ Public Class Win32
       Return l_Folder
     End If
 
-    l_Folder = Path.GetDirectoryName(GetType(Win32).Assembly.Location)
+    l_Folder = Path.GetDirectoryName(New Uri(GetType(Win32).Assembly.CodeBase).LocalPath)
     While l_Folder <> String.Empty AndAlso Not Directory.Exists(Path.Combine(l_Folder, "stubs", "Windows"))
       l_Folder = Path.GetDirectoryName(l_Folder)
     End While
