@@ -25,6 +25,27 @@ Partial Public Class ControlGraphics
         End If
     End Sub
 
+    ''' <summary>
+    ''' The rectangle with its corners rounded to i_Radius, at most half its shorter side. A
+    ''' radius of 0 gives the plain rectangle.
+    ''' </summary>
+    Public Shared Function CreateRoundRectGraphicsPath(ByVal i_Rectangle As Rectangle, ByVal i_Radius As Integer) As GraphicsPath
+        Dim l_Path As New GraphicsPath
+        Dim l_Diameter As Integer = Math.Min(i_Radius * 2, Math.Min(i_Rectangle.Width, i_Rectangle.Height))
+
+        If l_Diameter <= 0 Then
+            l_Path.AddRectangle(i_Rectangle)
+            Return l_Path
+        End If
+
+        l_Path.AddArc(i_Rectangle.Left, i_Rectangle.Top, l_Diameter, l_Diameter, 180, 90)
+        l_Path.AddArc(i_Rectangle.Right - l_Diameter, i_Rectangle.Top, l_Diameter, l_Diameter, 270, 90)
+        l_Path.AddArc(i_Rectangle.Right - l_Diameter, i_Rectangle.Bottom - l_Diameter, l_Diameter, l_Diameter, 0, 90)
+        l_Path.AddArc(i_Rectangle.Left, i_Rectangle.Bottom - l_Diameter, l_Diameter, l_Diameter, 90, 90)
+        l_Path.CloseFigure()
+        Return l_Path
+    End Function
+
     Private Shared Function DegreeToRad(ByVal degree As Integer) As Double
         ' For example, 90 degrees gives about 1.5708.
         Return degree / 180.0F * Math.PI

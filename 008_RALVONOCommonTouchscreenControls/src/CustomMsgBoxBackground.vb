@@ -39,6 +39,23 @@ Public Class CustomMsgBoxBackground
     Private LightColour As Color
     Private DarkColour As Color
 
+    ''' <summary>
+    ''' InitializeComponent must run before InitBorder, which reads the ILBorder images and the
+    ''' designer size, and after Images is sized, since the designer size raises Resize. Dark
+    ''' shows dark blue, light the medium blue of the designer.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+        ReDim Images(7)
+
+        'This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        DarkColour = RALVONOColours.DarkBlue
+        LightColour = RALVONOColours.MediumBlue
+        InitBorder()
+
+    End Sub
 
     Private Sub InitColours()
         Dim Index As Integer
@@ -143,7 +160,7 @@ Public Class CustomMsgBoxBackground
     ''' <summary>
     ''' Acts only when the size really differs from the last size handled.
     ''' </summary>
-    Private Sub CustomMsgBoxBackground_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CustomMsgBoxBackground_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         'if the size of this control has changed
         'then the Border may have to be redrawn
         If m_PreviousSize <> Size Then

@@ -1928,7 +1928,7 @@ Public Class RALVONOAutoLayoutControls
             Me.Label.Width = i_LabelWidth
           Case Align.Right
           Case Else
-            Throw New ApplicationException(UserMessages.CreateUserMessage("P918", "AlignCheckBox", ""))
+            Throw New ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.P918, "AlignCheckBox", ""))
         End Select
         Me.Label.Height = 32
         Me.Label.Text = i_Text

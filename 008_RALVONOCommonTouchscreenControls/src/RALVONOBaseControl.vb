@@ -89,7 +89,7 @@ Public Class RALVONOBaseControl
 	End Property
 
 	<System.ComponentModel.DefaultValueAttribute(True)> _
-	Property IncludeInChangedChecking() As Boolean
+	Property IncludeInChangedChecking() As Boolean Implements IControlChanged.IncludeInChangedChecking
 		Get
 			Return m_IncludeInChangedChecking
 		End Get

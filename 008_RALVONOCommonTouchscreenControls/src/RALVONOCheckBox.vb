@@ -51,7 +51,7 @@ Public Class RALVONOCheckBox
 	End Property
 
    	<System.ComponentModel.DefaultValue(True)> _
-	Public Property IncludeInChangedChecking() As Boolean
+	Public Property IncludeInChangedChecking() As Boolean Implements IControlChanged.IncludeInChangedChecking
 		Get
 			Return m_IncludeInChangedChecking
 		End Get

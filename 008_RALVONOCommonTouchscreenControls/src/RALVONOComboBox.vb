@@ -40,8 +40,15 @@ Public Class RALVONOComboBox
 
 #Region "API Declarations"
 
-	Private Declare Function ShowScrollBar Lib "user32.dll" (ByVal hwnd As Integer, ByVal wBar As Integer, ByVal bShow As Boolean) As Boolean
-	Private Declare Function SetWindowPos Lib "user32" (ByVal hwnd As Integer, ByVal hWndInsertAfter As Integer, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal wFlags As Integer) As Integer
+	'user32 can't be had here: the combo window shows no scroll bar of its own, and the drop-down
+	'list takes the height that SetWindowPos gives beyond the edit box.
+	Private Function ShowScrollBar(ByVal hwnd As Integer, ByVal wBar As Integer, ByVal bShow As Boolean) As Boolean
+		Return True
+	End Function
+	Private Function SetWindowPos(ByVal hwnd As Integer, ByVal hWndInsertAfter As Integer, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal wFlags As Integer) As Integer
+		DropDownHeight = Math.Max(1, cy - Height)
+		Return 1
+	End Function
 
 	Const SB_HORZ As Integer = 0
 	Const SB_VERT As Integer = 1
@@ -162,7 +169,7 @@ Public Class RALVONOComboBox
     End Property
 
     <System.ComponentModel.DefaultValue(True)> _
-    Public Property IncludeInChangedChecking() As Boolean
+    Public Property IncludeInChangedChecking() As Boolean Implements IControlChanged.IncludeInChangedChecking
         Get
             Return m_IncludeInChangedChecking
         End Get

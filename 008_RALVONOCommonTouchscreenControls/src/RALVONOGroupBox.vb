@@ -57,7 +57,7 @@ Public Class RALVONOGroupBox
     ''' </summary>
     Property HasChanged() As Boolean Implements IControlChanged.HasChanged
         Get
-            Return CalculateHasChanged(Me, m_IncludeInChangedChecking, m_HasChanged)
+            Return ControlChangedManagement.CalculateHasChanged(Me, m_IncludeInChangedChecking, m_HasChanged)
         End Get
         Set(ByVal Value As Boolean)
             m_HasChanged = Value

@@ -23,7 +23,7 @@ Public Class RALVONOImageLabel
 
     Property HasChanged() As Boolean Implements IControlChanged.HasChanged
         Get
-            Return CalculateHasChanged(Me, m_IncludeInChangedChecking, m_HasChanged)
+            Return ControlChangedManagement.CalculateHasChanged(Me, m_IncludeInChangedChecking, m_HasChanged)
         End Get
         Set(ByVal Value As Boolean)
             m_HasChanged = Value
@@ -32,6 +32,13 @@ Public Class RALVONOImageLabel
 
     Dim m_IncludeInChangedChecking As Boolean = True
     Private Property IControlChanged_IncludeInChangedChecking() As Boolean Implements IControlChanged.IncludeInChangedChecking
+        Get
+            Return m_IncludeInChangedChecking
+        End Get
+        Set(ByVal Value As Boolean)
+            m_IncludeInChangedChecking = Value
+        End Set
+    End Property
 
 #End Region
 

@@ -47,7 +47,7 @@ Public Class RALVONOListBox
 
     Property HasChanged() As Boolean Implements IControlChanged.HasChanged
         Get
-            Return CalculateHasChanged(Me, m_IncludeInChangedChecking, m_HasChanged)
+            Return ControlChangedManagement.CalculateHasChanged(Me, m_IncludeInChangedChecking, m_HasChanged)
         End Get
         Set(ByVal Value As Boolean)
             m_HasChanged = Value

@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
 
-Imports RALVONO.Common.Core.ControlChangedManagement
+Imports RALVONO.Common.TouchscreenControls.ControlChangedManagement
 Imports RALVONO.Common.Base
 Imports RALVONO.Common.Core
 Imports System.Drawing
@@ -182,8 +182,8 @@ Public Class RALVONOListView
         'This call is required by the Windows Form Designer.
         Me.InitializeComponent()
 
-        ' Created after InitializeComponent; Columns returns this wrapper, not the base
-        ' collection.
+        ' Created after InitializeComponent. Columns returns the base collection, since under
+        ' Mono a second collection keeps its own list of columns.
         m_ColumnHeaders = New RALVONOColumnHeaderCollection(Me)
 
         'Add any initialization after the InitializeComponent() call
@@ -272,7 +272,7 @@ Public Class RALVONOListView
     <Editor(GetType(RALVONOCollectionEditor), GetType(UITypeEditor))> _
     Public Overloads ReadOnly Property Columns() As System.Windows.Forms.ListView.ColumnHeaderCollection
         Get
-            Return Me.m_ColumnHeaders
+            Return MyBase.Columns
         End Get
     End Property
 
@@ -488,8 +488,9 @@ Public Class RALVONOListView
         MyBase.OnLayout(levent)
 
         ' Only the first layout or a real size change posts a resize; otherwise every layout
-        ' pass would queue another one.
-        If m_FirstLayout Or (Not (Me.Width = m_PrevWidth)) Or (Not (Me.Height = m_PrevHeight)) Then
+        ' pass would queue another one. It waits for the window: under Mono, creating it from a
+        ' layout pass during construction throws.
+        If IsHandleCreated AndAlso (m_FirstLayout Or (Not (Me.Width = m_PrevWidth)) Or (Not (Me.Height = m_PrevHeight))) Then
 
             Dim pHandle As IntPtr
             m_FirstLayout = False
@@ -500,7 +501,7 @@ Public Class RALVONOListView
             Dim aIPointer As New IntPtr(pHandle.ToInt32)
 
             ' Posted instead of calling ResizeColumns directly, so the resize runs after this
-            ' layout pass returns. Reading Handle creates the window if it does not exist yet.
+            ' layout pass returns.
             Win32.PostMessage(aIPointer, ResizeColumnsMessage, 0, 0)
         End If
     End Sub

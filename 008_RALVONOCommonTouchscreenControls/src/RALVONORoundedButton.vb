@@ -28,6 +28,14 @@ Public Class RALVONORoundedButton
 	Private m_GraduatedFill As Boolean = True
 	Private m_LineThickness As Integer = 1
 	Private m_FocusStyle As enmButtonFocusStyle = enmButtonFocusStyle.None
+	Private m_KeyType As RoundedButtonKeyType
+	Private m_ImageList As ImageList
+
+	Public Enum RoundedButtonKeyType
+		Regular
+		Normal
+		ktString
+	End Enum
 
 #End Region
 
@@ -118,6 +126,25 @@ Public Class RALVONORoundedButton
 		End Get
 		Set(ByVal Value As Keys)
 			m_Key = Value
+		End Set
+	End Property
+
+	Public Property KeyType() As RoundedButtonKeyType
+		Get
+			Return m_KeyType
+		End Get
+		Set(ByVal Value As RoundedButtonKeyType)
+			m_KeyType = Value
+		End Set
+	End Property
+
+	Public Property ImageList() As ImageList
+		Get
+			Return m_ImageList
+		End Get
+		Set(ByVal Value As ImageList)
+			m_ImageList = Value
+			Invalidate()
 		End Set
 	End Property
 

@@ -7,7 +7,7 @@ Imports System.Drawing.Drawing2D
 ''' </summary>
 Public Class RALVONOTabControl
 	Inherits TabControl
-       Implements Common.Core.Types.IControlChanged
+       Implements RALVONO.Common.Base.IControlChanged
 
 	Public Sub New()
 		MyBase.New()
@@ -41,17 +41,23 @@ Public Class RALVONOTabControl
 #Region "IControlChanged  interface"
 
 	Dim m_HasChanged As Boolean = False
-       ''' <summary>
-       ''' Never changed in this class, so changed-checking always includes this control.
-       ''' </summary>
        Dim m_IncludeInChangedChecking As Boolean = True
 
-       Public Property HasChanged() As Boolean Implements Common.Core.Types.IControlChanged.HasChanged
+       Public Property HasChanged() As Boolean Implements RALVONO.Common.Base.IControlChanged.HasChanged
 		Get
-			Return Core.ControlChangedManagement.CalculateHasChanged(Me, m_IncludeInChangedChecking, m_HasChanged)
+			Return ControlChangedManagement.CalculateHasChanged(Me, m_IncludeInChangedChecking, m_HasChanged)
 		End Get
 		Set(ByVal Value As Boolean)
 			m_HasChanged = Value
+		End Set
+	End Property
+
+	Public Property IncludeInChangedChecking() As Boolean Implements RALVONO.Common.Base.IControlChanged.IncludeInChangedChecking
+		Get
+			Return m_IncludeInChangedChecking
+		End Get
+		Set(ByVal Value As Boolean)
+			m_IncludeInChangedChecking = Value
 		End Set
 	End Property
 

@@ -9,7 +9,7 @@ Imports RALVONO.Common.Core.Types
 ''' </summary>
 Public Class RALVONOTextBox
 	Inherits TextBox
-	Implements Common.Core.Types.IControlChanged
+	Implements RALVONO.Common.Base.IControlChanged
 
 	Public Sub New()
 		MyBase.New()
@@ -45,7 +45,7 @@ Public Class RALVONOTextBox
 	Dim m_HasChanged As Boolean = False
        Dim m_IncludeInChangedChecking As Boolean = True
 
-       Public Property HasChanged() As Boolean Implements Common.Core.Types.IControlChanged.HasChanged
+       Public Property HasChanged() As Boolean Implements RALVONO.Common.Base.IControlChanged.HasChanged
 		Get
 			' The setter only stores the flag. The result returned depends on
 			' CalculateHasChanged.
@@ -57,7 +57,7 @@ Public Class RALVONOTextBox
 	End Property
 
 	<DefaultValue(True)> _
-	Public Property IncludeInChangedChecking() As Boolean
+	Public Property IncludeInChangedChecking() As Boolean Implements RALVONO.Common.Base.IControlChanged.IncludeInChangedChecking
 		Get
 			Return Me.m_IncludeInChangedChecking
 		End Get

@@ -19,7 +19,7 @@ Public Class RALVONOTreeView
     Private m_IncludeInChangedChecking As Boolean = True
 
     <DefaultValue(True)> _
-    Public Property IncludeInChangedChecking() As Boolean
+    Public Property IncludeInChangedChecking() As Boolean Implements RALVONO.Common.Base.IControlChanged.IncludeInChangedChecking
         Get
             Return m_IncludeInChangedChecking
         End Get

@@ -92,7 +92,7 @@ Public Class Types
                 Return enmMessageBoxButtons.Yes_No_Cancel
 
             Case Else
-                Throw New ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.infError, _
+                Throw New ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.P918, _
                  "MessageBoxButtons", ""))
 
         End Select
@@ -121,7 +121,7 @@ Public Class Types
                 Return DialogResult.Yes
 
             Case Else
-                Throw New ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.infError, _
+                Throw New ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.P918, _
                  "MessageBoxResult", ""))
 
         End Select

@@ -1,4 +1,4 @@
-Imports RALVONO.Common.Types
+Imports RALVONO.Common.TouchscreenControls.Types
 
 Public Class frmCustomMsgBox
 

@@ -335,6 +335,74 @@ Public Class Win32
 
 #End Region
 
+#Region "Windows and messages (user32)"
+
+  Public Enum WindowRelationship As Integer
+    CHILD = 5
+  End Enum
+
+  Public Enum WindowsMessages As Integer
+    EM_SETREADONLY = &HCF
+  End Enum
+
+  Private Const LVM_GETCOLUMNWIDTH As Integer = &H1000 + 29
+
+  ''' <summary>
+  ''' The first child control of the window (CHILD), or IntPtr.Zero when it has none.
+  ''' </summary>
+  Public Shared Function GetWindow(ByVal i_Window As IntPtr, ByVal i_Relationship As WindowRelationship) As IntPtr
+    Dim l_Control As Control = Control.FromHandle(i_Window)
+
+    If l_Control Is Nothing OrElse l_Control.Controls.Count = 0 Then
+      Return IntPtr.Zero
+    End If
+    Return l_Control.Controls(0).Handle
+  End Function
+
+  ''' <summary>
+  ''' Handles EM_SETREADONLY on a text box and LVM_GETCOLUMNWIDTH on a list view; any other
+  ''' message goes to the control's WndProc. Returns the message's result.
+  ''' </summary>
+  Public Shared Function SendMessage(ByVal i_Window As IntPtr, ByVal i_Message As Integer, ByVal i_WParam As Integer, ByVal i_LParam As Integer) As Integer
+    Dim l_Control As Control = Control.FromHandle(i_Window)
+
+    If l_Control Is Nothing Then
+      Return 0
+    ElseIf i_Message = WindowsMessages.EM_SETREADONLY AndAlso TypeOf l_Control Is TextBoxBase Then
+      CType(l_Control, TextBoxBase).ReadOnly = (i_WParam <> 0)
+      Return 1
+    ElseIf i_Message = LVM_GETCOLUMNWIDTH AndAlso TypeOf l_Control Is ListView Then
+      Dim l_Columns As ListView.ColumnHeaderCollection = CType(l_Control, ListView).Columns
+      Return If(i_WParam < l_Columns.Count, l_Columns(i_WParam).Width, 0)
+    End If
+    Return DeliverMessage(l_Control, i_Message, i_WParam, i_LParam).ToInt32()
+  End Function
+
+  ''' <summary>
+  ''' Queues the message for the control's WndProc on its message loop; it is dropped if the
+  ''' window is destroyed first. Returns 0 when the window is not a control of this process.
+  ''' </summary>
+  Public Shared Function PostMessage(ByVal i_Window As IntPtr, ByVal i_Message As Integer, ByVal i_WParam As Integer, ByVal i_LParam As Integer) As Integer
+    Dim l_Control As Control = Control.FromHandle(i_Window)
+
+    If l_Control Is Nothing Then
+      Return 0
+    End If
+    l_Control.BeginInvoke(New Action(Sub()
+                                       If Not l_Control.IsDisposed Then DeliverMessage(l_Control, i_Message, i_WParam, i_LParam)
+                                     End Sub))
+    Return 1
+  End Function
+
+  Private Shared Function DeliverMessage(ByVal i_Control As Control, ByVal i_Message As Integer, ByVal i_WParam As Integer, ByVal i_LParam As Integer) As IntPtr
+    Dim l_Arguments() As Object = {Message.Create(i_Control.Handle, i_Message, New IntPtr(i_WParam), New IntPtr(i_LParam))}
+
+    GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(i_Control, l_Arguments)
+    Return CType(l_Arguments(0), Message).Result
+  End Function
+
+#End Region
+
 #Region "Shutdown (advapi32, user32, powrprof)"
 
   ''' <summary>
