@@ -10,7 +10,7 @@ Public Class Common
 	' the display format.
 	Public Shared Sub InterceptValueInformation(ByVal i_WasRun As Boolean, ByVal i_Stream As Stream, ByVal i_DisplayFormat As TaskResultItemDisplayFormat, ByRef o_Value_Boolean As Boolean, ByRef o_Value_IntegerA As Integer, ByRef o_Value_IntegerB As Integer, ByRef o_Value_Float As Single)
 		' Every output is reset first, so a caller gets False or zero for anything not read:
-		' when the task was not run, for None and Custom, and before an unknown format throws.
+		' when the task was not run, for None and UseViewer, and before an unknown format throws.
 		o_Value_Boolean = False
 		o_Value_IntegerA = 0
 		o_Value_IntegerB = 0
@@ -19,19 +19,19 @@ Public Class Common
 		' was.
 		If i_WasRun Then
 			Select Case i_DisplayFormat
-				' None and Custom read nothing from the stream.
+				' None and UseViewer read nothing from the stream.
 				Case TaskResultItemDisplayFormat.None
-				Case TaskResultItemDisplayFormat.PassFail, TaskResultItemDisplayFormat.YesNo, TaskResultItemDisplayFormat.OnOff
+				Case TaskResultItemDisplayFormat.BooleanPassFail, TaskResultItemDisplayFormat.BooleanYesNo, TaskResultItemDisplayFormat.BooleanTrueFalse
 					StreamMethods.StreamLoad_Boolean(i_Stream, o_Value_Boolean)
-				Case TaskResultItemDisplayFormat.WholeNumber
+				Case TaskResultItemDisplayFormat.Integer
 					StreamMethods.StreamLoad_Integer(i_Stream, o_Value_IntegerA)
-				Case TaskResultItemDisplayFormat.Float, TaskResultItemDisplayFormat.Percent, TaskResultItemDisplayFormat.Time
+				Case TaskResultItemDisplayFormat.Number, TaskResultItemDisplayFormat.Percentage, TaskResultItemDisplayFormat.HHMMSS
 					StreamMethods.StreamLoad_Single(i_Stream, o_Value_Float)
-				' Ratio reads two integers in order, A and then B.
-				Case TaskResultItemDisplayFormat.Ratio
+				' AOutOfB reads two integers in order, A and then B.
+				Case TaskResultItemDisplayFormat.AOutOfB
 					StreamMethods.StreamLoad_Integer(i_Stream, o_Value_IntegerA)
 					StreamMethods.StreamLoad_Integer(i_Stream, o_Value_IntegerB)
-				Case TaskResultItemDisplayFormat.Custom
+				Case TaskResultItemDisplayFormat.UseViewer
 				' Any other format value, including an integer that does not match the enum,
 				' throws here.
 				Case Else

@@ -264,7 +264,7 @@ Public MustInherit Class TaskModuleInterfaceObject
 			Me.DestroyTaskModule()
 		Catch
 		End Try
-		If m_Host Is Nothing Then
+		If Not m_Host Is Nothing Then
 			m_Host = Nothing
 		End If
 	End Sub
@@ -348,7 +348,7 @@ Public MustInherit Class TaskModuleInterfaceObject
 			' keep TaskName and TaskRecordingName from an earlier command, or Nothing if none has
 			' run.
 			Select Case i_Command
-				Case TaskModuleCommand.NewTask
+				Case TaskModuleCommand.CreateTask
 					LoadTaskInfoFromHost()
 					StartTaskCreator()
 					Update()
@@ -360,7 +360,7 @@ Public MustInherit Class TaskModuleInterfaceObject
 					LoadTaskInfoFromHost()
 					StartTaskRunner()
 					Update()
-				Case TaskModuleCommand.ViewTaskResult
+				Case TaskModuleCommand.ViewTaskResultItems
 					StartTaskResultItemViewer()
 					Update()
 				Case TaskModuleCommand.PlayTaskRecording
@@ -374,15 +374,15 @@ Public MustInherit Class TaskModuleInterfaceObject
 				Case TaskModuleCommand.ConfigureTaskModule
 					StartTaskModuleConfigurator()
 					Update()
-				Case TaskModuleCommand.StartTool
+				Case TaskModuleCommand.RunTool
 					StartTool()
 					Update()
-				Case TaskModuleCommand.ReviewTaskResult
+				Case TaskModuleCommand.AnalyzeTaskRecording
 					StartTaskRecordingAnalyzer()
 					Update()
 				' A broadcast skips Update. The input data must be a Stream or the cast throws and
 				' is reported as a command failure.
-				Case (TaskModuleCommand.Broadcast)
+				Case (TaskModuleCommand.HandleBroadcast)
 					HandleBroadcast(CType(i_InputData, Stream))
 				Case Else
 					Throw New Exception("Task module command " & i_Command.ToString & " not supported.")
@@ -405,12 +405,12 @@ Public MustInherit Class TaskModuleInterfaceObject
 		Try
 			Try
 				Dim ResizeRect As System.Drawing.Rectangle
-				' Only Windowed modules are sized here. Modal and Windowless do nothing, and any
+				' Only Control modules are sized here. Dialog and Application do nothing, and any
 				' other value is reported as a failure.
 				Select Case GetPresentationType()
-					Case PresentationType.Modal
-					Case PresentationType.Windowless
-					Case PresentationType.Windowed
+					Case PresentationType.Dialog
+					Case PresentationType.Application
+					Case PresentationType.Control
 						' Get the client area of our parent's window. This is the area that we'll fill.
 						Dim parent As System.IntPtr = New System.IntPtr(Convert.ToInt32(ParentWindowHandle))
 						' GetClientRect returns client coordinates, so Left and Top are zero. A
@@ -539,12 +539,7 @@ Public MustInherit Class TaskModuleInterfaceObject
 		Try
 			m_Host.RequestTerminate()
 		Catch ex As Exception
-			If Me.Host Is Nothing Then
-				'The typeLib is not registered so pass to older version
-				m_Host.RequestTerminate()
-			Else
-				Throw New Exception("Error calling host with RequestTerminate.")
-			End If
+			Throw New Exception("Error calling host with RequestTerminate.")
 		End Try
 	End Sub
 
@@ -701,7 +696,7 @@ Public MustInherit Class TaskModuleInterfaceObject
 		m_Host.CurrentTaskResultItems_GetItemsInfo(o_TypeID, o_NumItems)
 	End Sub
 
-	Public Overridable Sub CurrentTaskResultItems_GetItem(ByVal i_ItemIndex As Integer, ByVal i_Stream As Stream, ByVal o_Text As String, ByVal o_Highlight As Boolean)
+	Public Overridable Sub CurrentTaskResultItems_GetItem(ByVal i_ItemIndex As Integer, ByVal i_Stream As Stream, ByRef o_Text As String, ByRef o_Highlight As Boolean)
 		m_Host.CurrentTaskResultItems_GetItem(i_ItemIndex, i_Stream, o_Text, o_Highlight)
 	End Sub
 
@@ -766,14 +761,14 @@ Public MustInherit Class TaskModuleInterfaceObject
 
 	Public Function HostSupportsSavingTaskResults() As Boolean
 		Dim SupportsItems As Boolean
-		m_Host.GetCapability(TaskModuleHostCapability.SaveTaskResult, SupportsItems)
+		m_Host.GetCapability(TaskModuleHostCapability.SupportsSavingTaskResults, SupportsItems)
 		Return SupportsItems
 	End Function
 
 	Public Function HostSupportsCreatingTaskRecordingForCurrentTask() As Boolean
 		Dim SupportsItems As Boolean
 		m_Host.GetCapability( _
-		TaskModuleHostCapability.CreateCurrentTaskRecording, _
+		TaskModuleHostCapability.SupportsCreatingTaskRecordingForCurrentTask, _
 		SupportsItems _
 		)
 		Return SupportsItems
@@ -782,7 +777,7 @@ Public MustInherit Class TaskModuleInterfaceObject
 	Public Function HostSupportsCreatingUserTasks() As Boolean
 		Dim SupportsItems As Boolean
 		m_Host.GetCapability( _
-		TaskModuleHostCapability.CreateUserTask, _
+		TaskModuleHostCapability.SupportsCreatingUserTasks, _
 		SupportsItems _
 		)
 		Return SupportsItems
@@ -791,7 +786,7 @@ Public MustInherit Class TaskModuleInterfaceObject
 	Public Function HostSupportsCreatingUserTaskRecordings() As Boolean
 		Dim SupportsItems As Boolean
 		m_Host.GetCapability( _
-		TaskModuleHostCapability.CreateUserTaskRecordings, _
+		TaskModuleHostCapability.SupportsCreatingUserTaskRecordings, _
 		SupportsItems _
 		)
 		Return SupportsItems
@@ -800,7 +795,7 @@ Public MustInherit Class TaskModuleInterfaceObject
 	Public Function HostSupportsCreatingUserMediaItems() As Boolean
 		Dim SupportsItems As Boolean
 		m_Host.GetCapability( _
-		TaskModuleHostCapability.CreateUserMediaItems, _
+		TaskModuleHostCapability.SupportsCreatingUserMediaItems, _
 		SupportsItems _
 		)
 		Return SupportsItems

@@ -348,6 +348,20 @@ Public Class Win32
   Private Const LVM_GETCOLUMNWIDTH As Integer = &H1000 + 29
 
   ''' <summary>
+  ''' The client area of the window, at 0, 0. Returns 0 when the window is not a control of this
+  ''' process.
+  ''' </summary>
+  Public Shared Function GetClientRect(ByVal i_Window As IntPtr, ByRef o_Rectangle As Drawing.Rectangle) As Integer
+    Dim l_Control As Control = Control.FromHandle(i_Window)
+
+    If l_Control Is Nothing Then
+      Return 0
+    End If
+    o_Rectangle = l_Control.ClientRectangle
+    Return 1
+  End Function
+
+  ''' <summary>
   ''' The first child control of the window (CHILD), or IntPtr.Zero when it has none.
   ''' </summary>
   Public Shared Function GetWindow(ByVal i_Window As IntPtr, ByVal i_Relationship As WindowRelationship) As IntPtr
