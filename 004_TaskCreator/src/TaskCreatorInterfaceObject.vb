@@ -28,7 +28,7 @@ Public Class TaskCreatorInterfaceObject
     End Function
 
     Protected Overrides Function GetPresentationType() As PresentationType
-        GetPresentationType = PresentationType.enmHosted
+        GetPresentationType = PresentationType.Application
     End Function
 
     Protected Overrides Sub CreateTaskModuleIfNotCreated()

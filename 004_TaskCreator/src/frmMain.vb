@@ -83,7 +83,7 @@ Public Class frmMain
             Try
                 l_frmCustomMsgBox.Title = "Warning"
                 l_frmCustomMsgBox.MessageText = "Task not saved. Do you want to save the task?"
-                l_frmCustomMsgBox.Buttons = RALVONO.Common.TouchscreenControls.Types.enmMessageBoxButtons.YesNo
+                l_frmCustomMsgBox.Buttons = RALVONO.Common.TouchscreenControls.Types.enmMessageBoxButtons.Yes_No
                 l_frmCustomMsgBox.Icons = MessageBoxIcon.Exclamation
                 If l_frmCustomMsgBox.ShowDialog() = RALVONO.Common.TouchscreenControls.Types.enmMessageBoxResult.Yes Then
                     GetPage()

@@ -41,7 +41,7 @@ Public Class TaskEditorInterfaceObject
     End Function
 
     Protected Overrides Function GetPresentationType() As PresentationType
-        Return PresentationType.NoScreenUpdate
+        Return PresentationType.Application
     End Function
 #End Region
 

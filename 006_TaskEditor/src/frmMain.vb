@@ -128,7 +128,7 @@ Public Class frmMain
                 With lMsgBox
                     .Title = "Warning"
                     .MessageText = "Task not saved. Do you want to save the task?"
-                    .Buttons = enmMessageBoxButtons.YesNo
+                    .Buttons = enmMessageBoxButtons.Yes_No
                     .Icons = MessageBoxIcon.Warning
                     ' Only Yes saves. After No, FormClosing still sets the flag, so the edits
                     ' count as declined.

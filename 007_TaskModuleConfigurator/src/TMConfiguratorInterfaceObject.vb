@@ -27,7 +27,7 @@ Imports RALVONO.TaskModuleInterfaceObject
     End Function
 
     Protected Overrides Function GetPresentationType() As RALVONO.TaskModuleInterface.PresentationType
-        Return RALVONO.TaskModuleInterface.PresentationType.Embedded
+        Return RALVONO.TaskModuleInterface.PresentationType.Application
     End Function
 
     Protected Overrides Sub CreateTaskModuleIfNotCreated()
@@ -96,7 +96,7 @@ Imports RALVONO.TaskModuleInterfaceObject
 
 #End Region
 
-    Public Sub SetApplicationContext(ByVal AppContext As System.Windows.Forms.ApplicationContext)
+    Public Sub SetApplicationContext(ByVal AppContext As System.Windows.Forms.ApplicationContext) Implements RALVONO.TaskModuleInterface.ITaskModuleRemoteHostable.SetApplicationContext
         m_AppContext = AppContext
     End Sub
 
