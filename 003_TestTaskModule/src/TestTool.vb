@@ -30,7 +30,7 @@ Public Class TestTool
                 Case 9
                     Dim hostColor As Integer
                     m_frmTestTool = New frmTestTool
-                    m_Host.GetColor(ColorType.COLOR_CONTROL_BACKGROUND, hostColor)
+                    m_Host.GetColor(ColorType.Background, hostColor)
                     m_frmTestTool.SetColor(hostColor)
                     ' Modal: Go does not return until the user closes the window.
                     m_frmTestTool.ShowDialog()
@@ -66,7 +66,7 @@ Public Class TestTool
     End Sub
 
     Private Overloads Sub GetPresentationType(ByRef Value As PresentationType) Implements ITaskModule.GetPresentationType
-        Value = PresentationType.lmPresentationTypeWinHandle
+        Value = PresentationType.Dialog
     End Sub
 
     Private Sub ResizeDisplay() Implements ITaskModule.ResizeDisplay

@@ -91,6 +91,10 @@ Public Class TaskModuleHost
             m_Module.GetPresentationType(l_PresentationType)
             m_Module.GetHandle(l_Handle)
             Print("Go(" & i_Command.ToString() & "): presentation " & l_PresentationType.ToString() & ", window " & l_Handle)
+            ' A Dialog module's Go is modal: it returns when the module is done.
+            If l_PresentationType = PresentationType.Dialog Then
+                TerminateModule()
+            End If
         Catch ex As Exception
             Dim l_Error As String = Nothing
             m_Module.GetErrorString(l_Error)

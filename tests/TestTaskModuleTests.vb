@@ -1,0 +1,53 @@
+Imports System.Drawing
+Imports System.Windows.Forms
+Imports Xunit
+Imports RALVONO.TaskModuleInterface
+
+' J4, J5: 003 TestTaskModule's TestTool through the example host, and its ResultViewer.
+Public Class TestTaskModuleTests
+
+    <Fact>
+    Public Sub TestTool_ShowsItsFormInTheHostsBackgroundColour()
+        Dim l_BackColor As Color
+        FormDriver.WhenShown(Of TestTaskModule.frmTestTool)(Sub(i_Form)
+                                                                 l_BackColor = i_Form.BackColor
+                                                                 i_Form.Close()
+                                                             End Sub)
+        Using l_Run As New HostedModule(TestFolder.Create(), GetType(TestTaskModule.TestTool), TaskModuleCommand.RunTool, Guid.NewGuid())
+            Assert.True(l_Run.Started)
+            Assert.Equal(Color.FromArgb(9, 16, 123).ToArgb(), l_BackColor.ToArgb())
+            Assert.True(l_Run.Host.Terminated)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TestTool_OtherCommandsAreNotSupported()
+        Using l_Run As New HostedModule(TestFolder.Create(), GetType(TestTaskModule.TestTool), TaskModuleCommand.CreateTask, Guid.NewGuid())
+            Assert.False(l_Run.Started)
+            Assert.Contains("host: Go(CreateTask) failed: TaskModuleCommand not supported", l_Run.Lines())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ResultViewer_ShowsInsideTheWindowOfTheHandle()
+        Using l_HostWindow As New Form With {.BackColor = Color.Red, .StartPosition = FormStartPosition.Manual, .Location = New Point(100, 100), .ClientSize = New Size(500, 350)},
+              l_Viewer As New TestTaskModule.ResultViewer()
+            l_HostWindow.Show()
+            l_Viewer.SetParent(l_HostWindow.Handle)
+            l_Viewer.Show()
+            Assert.NotNull(FormDriver.Find(Of PictureBox)(l_Viewer, "PictureBox1").Image)
+
+            ' The viewer's own colour shows where the host window's red was.
+            Dim l_Pixel As Func(Of Integer) = Function()
+                                                  Using l_Screen As New Bitmap(1, 1)
+                                                      Using l_Graphics As Graphics = Graphics.FromImage(l_Screen)
+                                                          l_Graphics.CopyFromScreen(l_HostWindow.PointToScreen(New Point(300, 200)), Point.Empty, New Size(1, 1))
+                                                      End Using
+                                                      Return l_Screen.GetPixel(0, 0).ToArgb()
+                                                  End Using
+                                              End Function
+            Assert.True(FormDriver.WaitFor(Function() l_Pixel() = l_Viewer.BackColor.ToArgb()))
+        End Using
+    End Sub
+
+End Class
