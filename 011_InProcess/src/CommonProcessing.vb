@@ -30,12 +30,18 @@ Public Class CommonProcessing
         o_Value = i_S
         Return True
     End Function
+    ''' <summary>
+    ''' Example.png, shipped beside this assembly: the picture used as a recording's image.
+    ''' </summary>
+    Public Shared Function ExampleImageFileName() As String
+        Return System.IO.Path.Combine(System.IO.Path.GetDirectoryName(New Uri(GetType(CommonProcessing).Assembly.CodeBase).LocalPath), "Example.png")
+    End Function
     Public Shared Sub DisplayCustomMessageBox(ByVal i_Title As String, ByVal i_MessageText As String)
         Dim CustomMessageBox As RALVONO.Common.TouchscreenControls.frmCustomMsgBox = _
             New RALVONO.Common.TouchscreenControls.frmCustomMsgBox
         CustomMessageBox.Title = i_Title
         CustomMessageBox.MessageText = i_MessageText
-        CustomMessageBox.Buttons = RALVONO.Common.Core.Types.enmMessageBoxButtons.CloseOnly
+        CustomMessageBox.Buttons = RALVONO.Common.TouchscreenControls.Types.enmMessageBoxButtons.OK
         CustomMessageBox.ShowDialog()
     End Sub
 End Class

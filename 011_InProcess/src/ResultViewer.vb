@@ -1,6 +1,6 @@
 Imports System.IO
 Imports RALVONO.Common.TouchscreenControls
-Imports RALVONO.Common.Core.Streams.StreamMethods
+Imports RALVONO.Common.Base.Streams.StreamMethods
 ''' <summary>
 ''' Shows one stored custom result and the text the host associates with it, inside a host window
 ''' set through SetParent.
@@ -104,7 +104,7 @@ Public Class ResultViewer
     Private Sub LoadCustomTaskResultFromStream(ByVal i_Stream As System.IO.Stream)
         Try
             ' Reads the codepage-1252 string that the runner writes for the custom result.
-            StreamLoad_StringCodepage1252(i_Stream, m_TaskResultText)
+            StreamLoad_AnsiString(i_Stream, m_TaskResultText)
             m_TaskResultLoaded = True
         Catch ex As Exception
             ' Clears, shows the message, then rethrows. AddTaskResult catches it, so the viewer

@@ -1,5 +1,5 @@
-Imports RALVONO.Common.Core.CommonProcessing
-Imports RALVONO.Common.Core.Streams.StreamMethods
+Imports RALVONO.Common.Core.Common
+Imports RALVONO.Common.Base.Streams.StreamMethods
 
 Public Class Task
 

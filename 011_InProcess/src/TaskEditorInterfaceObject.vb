@@ -1,7 +1,7 @@
 Imports System.Runtime.InteropServices
 Imports RALVONO.Common.Core
-Imports RALVONO.Common.Core.CommonProcessing
-Imports RALVONO.Common.Core.Streams.StreamMethods
+Imports RALVONO.Common.Core.Common
+Imports RALVONO.Common.Base.Streams.StreamMethods
 
 ''' <summary>
 ''' Fixed COM class GUID. Hosts locate this class through it.
@@ -17,7 +17,7 @@ Public Class TaskEditorInterfaceObject
 
     End Sub
 
-    Protected Overrides Function GetHandle() As UInteger
+    Protected Overrides Function GetHandle() As IntPtr
         ' Returns 0 while no dialog exists. Convert.ToUInt32 throws if the handle value is outside
         ' the UInt32 range.
         Dim l_Retval As UInteger = Convert.ToUInt32(0)
@@ -31,7 +31,7 @@ Public Class TaskEditorInterfaceObject
 
     Protected Overrides Function GetPresentationType() As TaskModuleInterface.PresentationType
 
-        Return TaskModuleInterface.PresentationType.NoPrimaryWorksurface
+        Return TaskModuleInterface.PresentationType.Dialog
 
     End Function
 
@@ -53,7 +53,7 @@ Public Class TaskEditorInterfaceObject
                 'If OK then save the task to stream.
                 'dispose of the form
                 m_Dialog.SetCaption("Task Creator", TaskName)
-                Dim l_Window As New Win32Window(ParentWindowHandle)
+                Dim l_Window As New RALVONO.Common.Base.Win32Window(ParentWindowHandle)
 
                 ' The task is saved only on OK. Any other result leaves the host's copy unchanged.
                 If m_Dialog.Go(l_Window) = Windows.Forms.DialogResult.OK Then
@@ -75,7 +75,7 @@ Public Class TaskEditorInterfaceObject
 
     End Sub
 
-    Protected Overrides Sub StartTaskEditor()
+    Protected Overrides Sub StartTaskEditor(ByVal i_CommandData As System.IO.Stream)
 
         ' This runs outside the Try, so a failure here skips the Dispose below.
         CreateTaskModuleIfNotCreated()
@@ -84,7 +84,7 @@ Public Class TaskEditorInterfaceObject
             ' The stored task is requested from the host before the dialog is shown.
             LoadLastTaskVersionFromHost()
             m_Dialog.SetCaption("Task Editor", TaskName)
-            Dim l_Window As New Win32Window(ParentWindowHandle)
+            Dim l_Window As New RALVONO.Common.Base.Win32Window(ParentWindowHandle)
 
             'Wait for close
             'If OK then save the task to stream.
@@ -123,12 +123,19 @@ Public Class TaskEditorInterfaceObject
             i_Task.SaveToStream(l_Stream)
             ' Rewound so the host reads the saved task from its first byte.
             RewindStream(l_Stream)
-            SetTaskVersionForCurrentTask(l_Stream)
+            SetTaskVersionForCurrentTask(l_Stream, String.Empty, False, False, Nothing)
 
         Finally
             l_Stream = Nothing
         End Try
 
+    End Sub
+
+    Protected Overrides Sub DestroyTaskModule()
+        If (m_Dialog IsNot Nothing) Then
+            m_Dialog.Dispose()
+            m_Dialog = Nothing
+        End If
     End Sub
 
 End Class

@@ -29,7 +29,7 @@ Public Class TaskRecordingEditorInterfaceObject
 #End Region	' Constructors
 
 
-    Protected Overrides Function GetHandle() As UInteger
+    Protected Overrides Function GetHandle() As IntPtr
 
         ' Zero means no dialog exists yet.
         Dim Handle As UInteger = Convert.ToUInt32(0)
@@ -45,7 +45,7 @@ Public Class TaskRecordingEditorInterfaceObject
     End Function
 
     Protected Overrides Function GetPresentationType() As TaskModuleInterface.PresentationType
-        Return TaskModuleInterface.PresentationType.Screen
+        Return TaskModuleInterface.PresentationType.Dialog
     End Function
 
 	'------------------------------------------------------------
@@ -70,7 +70,7 @@ Public Class TaskRecordingEditorInterfaceObject
 
 				LoadCurrentTaskRecordingFromHost()
 
-				Dim DialogResult As DialogResult = m_Dialog.Go(New Win32Window(ParentWindowHandle))
+				Dim DialogResult As DialogResult = m_Dialog.Go(New RALVONO.Common.Base.Win32Window(ParentWindowHandle))
 
 				If DialogResult = DialogResult.OK Then
 					' the task module has finished normally
@@ -99,7 +99,7 @@ Public Class TaskRecordingEditorInterfaceObject
 
 		m_Dialog.ClearTaskRecording()
 
-		CommonProcessing.SetBusyCursor()
+		RALVONO.Common.Core.Common.SetBusyCursor()
 		' Finally restores the cursor even when loading throws.
 		Try
 
@@ -107,10 +107,17 @@ Public Class TaskRecordingEditorInterfaceObject
 
 		Finally
 
-			CommonProcessing.HideBusyCursor()
+			RALVONO.Common.Core.Common.HideBusyCursor()
 
 		End Try
 
 	End Sub
+
+    Protected Overrides Sub DestroyTaskModule()
+        If (m_Dialog IsNot Nothing) Then
+            m_Dialog.Dispose()
+            m_Dialog = Nothing
+        End If
+    End Sub
 
 End Class

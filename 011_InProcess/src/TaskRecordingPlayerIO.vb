@@ -28,7 +28,7 @@ Public Class TaskRecordingPlayerInterfaceObject
 #End Region    ' Constructors
 
 
-    Protected Overrides Function GetHandle() As UInteger
+    Protected Overrides Function GetHandle() As IntPtr
 
         ' Stays zero until the dialog is created.
         Dim Handle As UInteger = Convert.ToUInt32(0)
@@ -42,7 +42,7 @@ Public Class TaskRecordingPlayerInterfaceObject
     End Function
 
     Protected Overrides Function GetPresentationType() As TaskModuleInterface.PresentationType
-        Return TaskModuleInterface.PresentationType.Screen
+        Return TaskModuleInterface.PresentationType.Dialog
     End Function
 
     '------------------------------------------------------------
@@ -68,7 +68,7 @@ Public Class TaskRecordingPlayerInterfaceObject
                 ' Loading needs the dialog, so CreateTaskModuleIfNotCreated runs first.
                 LoadCurrentTaskRecordingFromHost()
 
-                m_Dialog.StartPlaying(New Win32Window(ParentWindowHandle))
+                m_Dialog.StartPlaying(New RALVONO.Common.Base.Win32Window(ParentWindowHandle))
 
             End Using
 
@@ -91,17 +91,24 @@ Public Class TaskRecordingPlayerInterfaceObject
         ' The old recording is cleared before the new stream is read.
         m_Dialog.ClearTaskRecording()
 
-        CommonProcessing.SetBusyCursor()
+        RALVONO.Common.Core.Common.SetBusyCursor()
         Try
 
             m_Dialog.LoadTaskRecordingFromStream(o_Stream)
 
         Finally
 
-            CommonProcessing.HideBusyCursor()
+            RALVONO.Common.Core.Common.HideBusyCursor()
 
         End Try
 
+    End Sub
+
+    Protected Overrides Sub DestroyTaskModule()
+        If (m_Dialog IsNot Nothing) Then
+            m_Dialog.Dispose()
+            m_Dialog = Nothing
+        End If
     End Sub
 
 End Class

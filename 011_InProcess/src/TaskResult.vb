@@ -1,6 +1,6 @@
 Imports System.IO
 Imports RALVONO.Common.Core
-Imports RALVONO.Common.Core.Streams
+Imports RALVONO.Common.Base.Streams
 
 
 ''' <summary>
@@ -38,7 +38,7 @@ Public Class TaskResult
 	'------------------------------------------------------------
 	Public Sub Clear()
 
-		m_TypeID = CommonProcessing.ZeroGUID()
+		m_TypeID = RALVONO.Common.Base.Common.ZeroGUID()
 		StreamMethods.ClearStream(Me.Stream)
 
 	End Sub
@@ -64,7 +64,7 @@ Public Class TaskResult
 					StreamLoad_Stream(i_Stream, Me.Stream)
 
 				Case Else
-					CommonProcessing.ThrowUnrecognizedDataFormat()
+					RALVONO.Common.Core.Common.ThrowUnrecognizedDataFormat()
 
 			End Select
 

@@ -23,7 +23,7 @@ Public Class TaskResultItemViewerInterfaceObject
     End Function
 
     Protected Overrides Function GetPresentationType() As PresentationType
-        Return PresentationType.MultiViewer
+        Return PresentationType.Control
     End Function
 
     Protected Overrides Sub ResizeControl(ByVal i_Left As Integer, ByVal i_Top As Integer, ByVal i_Width As Integer, ByVal i_Height As Integer)
@@ -64,8 +64,8 @@ Public Class TaskResultItemViewerInterfaceObject
         ' Requires the control from CreateTaskModuleIfNotCreated; clearing first keeps a repeated
         ' start from duplicating results.
         m_Control.Clear()
-        m_Control.ForegroundColor = GetColor(ColorType.TouchscreenButtonForeground)
-        m_Control.BackgroundColor = GetColor(ColorType.ContentAreaBackground)
+        m_Control.ForegroundColor = GetColor(ColorType.Foreground)
+        m_Control.BackgroundColor = GetColor(ColorType.Background)
 
         For l_Index As Integer = 0 To l_ResultCount - 1
             CurrentTaskResultItems_GetItem(l_Index, l_ResultStream, l_ResultType, l_Processed)
@@ -75,8 +75,8 @@ Public Class TaskResultItemViewerInterfaceObject
             m_Control.AddTaskResult(l_ResultStream, l_ResultType, l_Processed)
         Next
 
-        m_Control.ForegroundColor = GetColor(ColorType.TouchscreenButtonForeground)
-        m_Control.BackgroundColor = GetColor(ColorType.ContentAreaBackground)
+        m_Control.ForegroundColor = GetColor(ColorType.Foreground)
+        m_Control.BackgroundColor = GetColor(ColorType.Background)
 
         m_Control.Show()
         m_Control.Invalidate()

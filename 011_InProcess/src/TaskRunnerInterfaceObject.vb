@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Drawing
 Imports System.Runtime.InteropServices
 Imports RALVONO.Common.Core
-Imports RALVONO.Common.Core.Streams
+Imports RALVONO.Common.Base.Streams
 
 ''' <summary>
 ''' Fixed COM class identity the host creates this object by.
@@ -24,7 +24,7 @@ Imports RALVONO.Common.Core.Streams
 	' function to return the window handle. 
     ' Do not create the window from this function, do it from startTaskrunner.
 	'------------------------------------------------------------
-	Protected Overrides Function GetHandle() As UInteger
+	Protected Overrides Function GetHandle() As IntPtr
 
 		Dim Handle As UInteger = Convert.ToUInt32(0)
 
@@ -37,7 +37,7 @@ Imports RALVONO.Common.Core.Streams
 	End Function
 
     Protected Overrides Function GetPresentationType() As TaskModuleInterface.PresentationType
-        Return TaskModuleInterface.PresentationType.Screen
+        Return TaskModuleInterface.PresentationType.Dialog
     End Function
 
     Protected Overrides Sub CreateTaskModuleIfNotCreated()
@@ -73,17 +73,24 @@ Imports RALVONO.Common.Core.Streams
     End Sub
 
     Protected Overrides Sub LoadTaskFromStream(ByVal i_Stream As Stream)
-        CommonProcessing.SetBusyCursor()
+        RALVONO.Common.Core.Common.SetBusyCursor()
 
         Try
             ' m_Dialog must already exist. This method never creates it.
             m_Dialog.Task.LoadFromStream(i_Stream)
 
         Finally
-            CommonProcessing.HideBusyCursor()
+            RALVONO.Common.Core.Common.HideBusyCursor()
 
         End Try
 
+    End Sub
+
+    Protected Overrides Sub DestroyTaskModule()
+        If (m_Dialog IsNot Nothing) Then
+            m_Dialog.Dispose()
+            m_Dialog = Nothing
+        End If
     End Sub
 
 End Class

@@ -2,9 +2,8 @@ Imports RALVONO.Common.Core
 Imports RALVONO.Common.TouchscreenControls
 Imports System.IO
 Imports RALVONO.Common.Core.Constants
-Imports RALVONO.Common.Core.ErrorHandler
 Imports RALVONO.Common.Core.Types
-Imports RALVONO.Common.Core.CommonProcessing
+Imports RALVONO.Common.Core.Common
 
 Public Class frmTaskRecordingEditor
     Inherits RALVONO.Common.TouchscreenControls.frmBase
@@ -43,7 +42,7 @@ Public Class frmTaskRecordingEditor
 
             Dialog.Title = "Question"
             Dialog.MessageText = "Do you want to save the recording?"
-            Dialog.Buttons = RALVONO.Common.Core.Types.enmMessageBoxButtons.YesNoCancel
+            Dialog.Buttons = RALVONO.Common.TouchscreenControls.Types.enmMessageBoxButtons.Yes_No_Cancel
 
             Result = Dialog.ShowDialog()
 

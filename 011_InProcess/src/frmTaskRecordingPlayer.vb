@@ -4,10 +4,8 @@ Imports System.IO
 Imports System.Threading
 Imports RALVONO.Common
 Imports RALVONO.Common.Core
-Imports RALVONO.Common.Core.Streams
+Imports RALVONO.Common.Base.Streams
 Imports RALVONO.Common.TouchscreenControls
-Imports TaskModuleInterface.Net
-Imports TaskModuleInterface.Net.TaskObjectFactory
 
 Public Class frmTaskRecordingPlayer
 #Region "Data Types"
@@ -161,7 +159,7 @@ Public Class frmTaskRecordingPlayer
             ' rather than from the end just written.
             RewindStream(l_TaskRecordingStream)
 
-            InterfaceObject.CreateUserTask(GlobalConstants.TaskTypeID, l_DisplayName, l_Description, GlobalConstants.TaskRunnerTaskModuleID, l_ObjectID, l_TaskRecordingStream)
+            InterfaceObject.CreateUserTask(GlobalConstants.TaskTypeID, l_DisplayName, l_Description, GlobalConstants.TaskRunnerTaskModuleID, l_TaskRecordingStream, False, False, Nothing, l_ObjectID)
             DisplayCustomMessageBox("Information", "Task created.")
 
         Finally
@@ -183,7 +181,7 @@ Public Class frmTaskRecordingPlayer
             Try
                 InterfaceObject.CreateUserMediaItem(l_DisplayName, l_Description, GlobalConstants.MediaItemFormat_PNG, l_MediaItemID, l_MediaItemStream)
 
-                l_Image = New Bitmap("C:\Olympus RALVONO\Task module templates\DotNet\In Process\Example.png")
+                l_Image = New Bitmap(ExampleImageFileName())
 
                 ' Save the screen shot directly to this stream:
                 l_Image.Save(l_MediaItemStream, ImageFormat.Png)
@@ -297,7 +295,7 @@ Public Class frmTaskRecordingPlayer
         Dim l_ImageStream As MemoryStream
 
         Try
-            l_Image = New Bitmap("C:\Olympus RALVONO\Task module templates\DotNet\In Process\Example.png")
+            l_Image = New Bitmap(ExampleImageFileName())
             l_ImageStream = New MemoryStream
             l_Image.Save(l_ImageStream, ImageFormat.Png)
             ' Rewound so the host reads the PNG from its first byte.

@@ -1,6 +1,6 @@
 Imports System.IO
-Imports RALVONO.Common.Core.CommonProcessing
-Imports RALVONO.Common.Core.Streams.StreamMethods
+Imports RALVONO.Common.Core.Common
+Imports RALVONO.Common.Base.Streams.StreamMethods
 
 ''' <summary>
 ''' Modal runner for one task. Each Guess click records one attempt, and closing the form by any
@@ -68,7 +68,7 @@ Public Class frmTaskRunner
         m_NumAttempts += 1
 
         If (m_RunState.EnteredDigit = Me.Task.RequiredInputValue) Then
-            m_TaskCompletionStatus = TaskModuleInterface.TaskCompletionStatus.StatusCorrect
+            m_TaskCompletionStatus = TaskModuleInterface.TaskCompletionStatus.Completed
             ' Close raises FormClosing, so EndTask sends StatusCorrect to the host.
             Close()
         Else
@@ -106,7 +106,7 @@ Public Class frmTaskRunner
 
     Private Sub InitializeTaskRun()
         ' The status stays incorrect unless a guess matches, so Cancel reports incorrect.
-        m_TaskCompletionStatus = TaskModuleInterface.TaskCompletionStatus.StatusIncorrect
+        m_TaskCompletionStatus = TaskModuleInterface.TaskCompletionStatus.Started
         m_NumAttempts = 0
         m_StartTime = Now
     End Sub
@@ -175,9 +175,9 @@ Public Class frmTaskRunner
         l_TaskResult.TypeID = GlobalConstants.TaskResultType_CustomResult
         ' 1 or 2 attempts give "quick", and 3 or more give "slow".
         If m_NumAttempts < 3 Then
-            StreamSave_StringCodepage1252(l_TaskResult.Stream, "You were quick")
+            StreamSave_AnsiString(l_TaskResult.Stream, "You were quick")
         Else
-            StreamSave_StringCodepage1252(l_TaskResult.Stream, "You were slow")
+            StreamSave_AnsiString(l_TaskResult.Stream, "You were slow")
         End If
     End Sub
 
@@ -192,7 +192,7 @@ Public Class frmTaskRunner
             ' Writing left the position at the end, so it is rewound for the host to read from the
             ' start.
             RewindStream(l_TaskResult.Stream)
-            Me.InterfaceObject.AddTaskResult(l_TaskResult.TypeID, l_TaskResult.Stream)
+            Me.InterfaceObject.AddTaskResultItem(New TaskResultItem With {.TypeID = l_TaskResult.TypeID, .Stream = l_TaskResult.Stream, .WasRun = True})
 
         Next index
     End Sub
@@ -204,7 +204,7 @@ Public Class frmTaskRunner
         Try
             'This picture is just static in this demo.  You will want to replace it with a shot of
             'the current state of your gui as your task runs.
-            l_Bitmap = New System.Drawing.Bitmap("C:\Minoza RALVONO\Task module templates\DotNet\In Process\Example.png")
+            l_Bitmap = New System.Drawing.Bitmap(ExampleImageFileName())
             l_Stream = New MemoryStream
             l_Bitmap.Save(l_Stream, System.Drawing.Imaging.ImageFormat.Png)
             RewindStream(l_Stream)

@@ -89,11 +89,13 @@ Public Class TaskModuleHost
             Dim l_PresentationType As PresentationType
             Dim l_Handle As UInteger
             m_Module.GetPresentationType(l_PresentationType)
-            m_Module.GetHandle(l_Handle)
-            Print("Go(" & i_Command.ToString() & "): presentation " & l_PresentationType.ToString() & ", window " & l_Handle)
-            ' A Dialog module's Go is modal: it returns when the module is done.
+            ' A Dialog module's Go is modal: it returns when the module is done, its window gone.
             If l_PresentationType = PresentationType.Dialog Then
+                Print("Go(" & i_Command.ToString() & "): presentation Dialog, done")
                 TerminateModule()
+            Else
+                m_Module.GetHandle(l_Handle)
+                Print("Go(" & i_Command.ToString() & "): presentation " & l_PresentationType.ToString() & ", window " & l_Handle)
             End If
         Catch ex As Exception
             Dim l_Error As String = Nothing
