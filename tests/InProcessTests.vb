@@ -26,12 +26,14 @@ Public Class InProcessTests
         End Using
     End Sub
 
-    ' Runs the task, guessing each value in turn; a wrong one is answered at its message box.
-    Friend Shared Function RunTask(ByVal i_DataFolder As String, ByVal i_TaskID As Guid, ByVal ParamArray i_Guesses() As String) As HostedModule
+    ' Runs the task, guessing each value in turn, the later ones after the pause; a wrong one is
+    ' answered at its message box.
+    Friend Shared Function RunTask(ByVal i_DataFolder As String, ByVal i_TaskID As Guid, ByVal i_PauseMilliseconds As Integer, ByVal ParamArray i_Guesses() As String) As HostedModule
         Dim l_Messages As New List(Of String)
         Dim l_Next As Integer = 0
         Dim l_Guess As Action(Of InProcess.frmTaskRunner) = Nothing
         l_Guess = Sub(i_Form)
+                      If l_Next > 0 Then Threading.Thread.Sleep(i_PauseMilliseconds)
                       FormDriver.Find(Of RALVONOTextBox)(i_Form, "ctlEnteredValue").Text = i_Guesses(l_Next)
                       l_Next += 1
                       If l_Next < i_Guesses.Length Then
@@ -56,7 +58,7 @@ Public Class InProcessTests
         Assert.Equal(New Guid("{0A236835-F5C5-4E5D-8A93-3B6359439B99}").ToByteArray().Concat(BitConverter.GetBytes(5)),
                      File.ReadAllBytes(Path.Combine(TaskFolder(l_Folder, l_TaskID), "version1.bin")))
 
-        Using l_Run As HostedModule = RunTask(l_Folder, l_TaskID, "3", "5")
+        Using l_Run As HostedModule = RunTask(l_Folder, l_TaskID, 0, "3", "5")
             Assert.True(l_Run.Host.Terminated)
             Assert.Contains(l_Run.Lines(), Function(i_Line) i_Line.StartsWith("host: SetTaskRecordingImage ") AndAlso i_Line.EndsWith("format cf6dd4d0-34e1-4ad9-bd6d-8e963c451cb9"))
         End Using

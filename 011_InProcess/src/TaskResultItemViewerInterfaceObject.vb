@@ -75,9 +75,6 @@ Public Class TaskResultItemViewerInterfaceObject
             m_Control.AddTaskResult(l_ResultStream, l_ResultType, l_Processed)
         Next
 
-        m_Control.ForegroundColor = GetColor(ColorType.Foreground)
-        m_Control.BackgroundColor = GetColor(ColorType.Background)
-
         m_Control.Show()
         m_Control.Invalidate()
     End Sub

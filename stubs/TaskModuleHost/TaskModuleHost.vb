@@ -107,11 +107,15 @@ Public Class TaskModuleHost
     End Function
 
     ''' <summary>
-    ''' Runs the message loop until the module has terminated.
+    ''' Runs the message loop until the module has terminated, or the user has closed the host's
+    ''' window (a Control module placed in it never asks to terminate).
     ''' </summary>
     Public Sub Run()
         If Not m_Terminated Then
             Application.Run(m_Context)
+        End If
+        If Not m_Terminated Then
+            TerminateModule()
         End If
     End Sub
 
@@ -392,8 +396,8 @@ Public Class TaskModuleHost
     End Sub
 
     ''' <summary>
-    ''' Writes the item's value into i_Stream. The text is the item's name with its value as the
-    ''' host shows it, and an item that was not run is highlighted.
+    ''' Writes the item's value into i_Stream. The text is the item's name (or its number) with its
+    ''' value as the host shows it, and an item that was not run is highlighted.
     ''' </summary>
     Public Sub CurrentTaskResultItems_GetItem(ByVal i_ItemIndex As Integer, ByVal i_Stream As Object, ByRef o_Text As String, ByRef o_Highlight As Boolean) Implements ITaskModuleHost1.CurrentTaskResultItems_GetItem
         Dim l_Item As TaskResultItem = LoadResultItems(m_CurrentTaskID)(i_ItemIndex)
@@ -402,7 +406,7 @@ Public Class TaskModuleHost
         StreamMethods.ClearStream(l_Stream)
         l_Item.Stream.Position = 0
         l_Item.Stream.CopyTo(l_Stream)
-        o_Text = l_Item.Name & ": " & ValueText(l_Item)
+        o_Text = If(l_Item.Name <> String.Empty, l_Item.Name, "Result item " & (i_ItemIndex + 1)) & ": " & ValueText(l_Item)
         o_Highlight = Not l_Item.WasRun
     End Sub
 
@@ -469,14 +473,20 @@ Public Class TaskModuleHost
         Print("SetTaskRecordingImage " & i_TaskRecordingID.ToString() & ": " & l_Bytes.Length & " bytes, format " & i_MediaItemFormatID.ToString())
     End Sub
 
+    ''' <summary>
+    ''' A new, empty stream for the current recording's new content; EndUpdate makes it the
+    ''' recording.
+    ''' </summary>
     Public Sub CurrentTaskRecording_BeginUpdate(ByRef i_Stream As Object) Implements ITaskModuleHost1.CurrentTaskRecording_BeginUpdate
-        m_UpdateStream = New FileStream(RecordingFile(m_CurrentTaskRecordingID, ".bin"), FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
+        m_UpdateStream = New FileStream(RecordingFile(m_CurrentTaskRecordingID, ".update"), FileMode.Create, FileAccess.ReadWrite)
         i_Stream = m_UpdateStream
     End Sub
 
     Public Sub CurrentTaskRecording_EndUpdate() Implements ITaskModuleHost1.CurrentTaskRecording_EndUpdate
         m_UpdateStream.Dispose()
         m_UpdateStream = Nothing
+        File.Copy(RecordingFile(m_CurrentTaskRecordingID, ".update"), RecordingFile(m_CurrentTaskRecordingID, ".bin"), True)
+        File.Delete(RecordingFile(m_CurrentTaskRecordingID, ".update"))
         Print("CurrentTaskRecording_EndUpdate " & m_CurrentTaskRecordingID.ToString() & ": " & New FileInfo(RecordingFile(m_CurrentTaskRecordingID, ".bin")).Length & " bytes")
     End Sub
 
