@@ -95,6 +95,24 @@ Public Class InProcessTests
     End Sub
 
     <Fact>
+    Public Sub Edit_ShowsTheLastVersionAndSavesTheNewValueOnOK()
+        Dim l_Folder As String = TestFolder.Create(), l_TaskID As Guid = Guid.NewGuid()
+        CreateTask(l_Folder, l_TaskID, "5")
+        Dim l_Shown As String = Nothing
+        FormDriver.WhenShown(Of InProcess.frmTaskEditor)(Sub(i_Form)
+                                                              Dim l_Value As RALVONOTextBox = FormDriver.Find(Of RALVONOTextBox)(i_Form, "ctlRequiredInputValue")
+                                                              l_Shown = i_Form.Text & " " & l_Value.Text
+                                                              l_Value.Text = "7"
+                                                              FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnOK").Go()
+                                                          End Sub)
+        Using l_Run As New HostedModule(l_Folder, GetType(InProcess.TaskEditorInterfaceObject), TaskModuleCommand.EditTask, l_TaskID)
+            Assert.True(l_Run.Host.Terminated)
+        End Using
+        Assert.Equal("Task Editor [Task " & l_TaskID.ToString().Substring(0, 8) & "] 5", l_Shown)
+        Assert.Equal(BitConverter.GetBytes(7), File.ReadAllBytes(Path.Combine(TaskFolder(l_Folder, l_TaskID), "version2.bin")).Skip(16))
+    End Sub
+
+    <Fact>
     Public Sub EmptyGuess_FailsBeforeAnAttemptIsCounted()
         Dim l_Folder As String = TestFolder.Create(), l_TaskID As Guid = Guid.NewGuid()
         CreateTask(l_Folder, l_TaskID, "5")
