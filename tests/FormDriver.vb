@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.Reflection
 Imports System.Windows.Forms
 
@@ -25,6 +26,16 @@ Public Module FormDriver
 
     Public Function Find(Of T As Control)(ByVal i_Parent As Control, ByVal i_Name As String) As T
         Return CType(i_Parent.Controls.Find(i_Name, True).Single(), T)
+    End Function
+
+    ' The colour on the screen at a point of a control's client area.
+    Public Function ScreenPixel(ByVal i_Control As Control, ByVal i_Point As Point) As Integer
+        Using l_Screen As New Bitmap(1, 1)
+            Using l_Graphics As Graphics = Graphics.FromImage(l_Screen)
+                l_Graphics.CopyFromScreen(i_Control.PointToScreen(i_Point), Point.Empty, New Size(1, 1))
+            End Using
+            Return l_Screen.GetPixel(0, 0).ToArgb()
+        End Using
     End Function
 
     ' Runs the message loop until the condition holds, for at most five seconds.

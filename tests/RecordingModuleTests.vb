@@ -147,15 +147,7 @@ Public Class RecordingModuleTests
             Assert.Equal(l_Run.Host.Window.ClientSize.Width, l_Viewer.Width)
 
             ' Placed inside the host's window: the viewer's colour shows there.
-            Dim l_Pixel As Func(Of Integer) = Function()
-                                                  Using l_Screen As New Bitmap(1, 1)
-                                                      Using l_Graphics As Graphics = Graphics.FromImage(l_Screen)
-                                                          l_Graphics.CopyFromScreen(l_Run.Host.Window.PointToScreen(New Point(400, 590)), Point.Empty, New Size(1, 1))
-                                                      End Using
-                                                      Return l_Screen.GetPixel(0, 0).ToArgb()
-                                                  End Using
-                                              End Function
-            Assert.True(FormDriver.WaitFor(Function() l_Pixel() = l_Viewer.BackColor.ToArgb()))
+            Assert.True(FormDriver.WaitFor(Function() FormDriver.ScreenPixel(l_Run.Host.Window, New Point(400, 590)) = l_Viewer.BackColor.ToArgb()))
         End Using
     End Sub
 

@@ -38,15 +38,7 @@ Public Class TestTaskModuleTests
             Assert.NotNull(FormDriver.Find(Of PictureBox)(l_Viewer, "PictureBox1").Image)
 
             ' The viewer's own colour shows where the host window's red was.
-            Dim l_Pixel As Func(Of Integer) = Function()
-                                                  Using l_Screen As New Bitmap(1, 1)
-                                                      Using l_Graphics As Graphics = Graphics.FromImage(l_Screen)
-                                                          l_Graphics.CopyFromScreen(l_HostWindow.PointToScreen(New Point(300, 200)), Point.Empty, New Size(1, 1))
-                                                      End Using
-                                                      Return l_Screen.GetPixel(0, 0).ToArgb()
-                                                  End Using
-                                              End Function
-            Assert.True(FormDriver.WaitFor(Function() l_Pixel() = l_Viewer.BackColor.ToArgb()))
+            Assert.True(FormDriver.WaitFor(Function() FormDriver.ScreenPixel(l_HostWindow, New Point(300, 200)) = l_Viewer.BackColor.ToArgb()))
         End Using
     End Sub
 
