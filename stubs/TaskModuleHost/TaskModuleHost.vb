@@ -39,6 +39,7 @@ Public Class TaskModuleHost
         m_Output = i_Output
         m_Window = New Form With {.Text = "Task Module Host", .StartPosition = FormStartPosition.Manual, .Location = New Point(0, 0), .ClientSize = New Size(800, 600)}
         m_Context = New ApplicationContext(m_Window)
+        AddHandler Application.ThreadException, AddressOf ReportException
     End Sub
 
 #Region "Running a module"
@@ -132,6 +133,25 @@ Public Class TaskModuleHost
         End If
     End Sub
 
+    ''' <summary>
+    ''' An exception that a module's own event handler lets escape is reported, and the user goes
+    ''' on, as a Windows Forms host does. Under Mono the control whose click threw keeps the mouse,
+    ''' and every later click would go to it, so the mouse is let go as Windows does.
+    ''' </summary>
+    Private Sub ReportException(ByVal sender As Object, ByVal e As Threading.ThreadExceptionEventArgs)
+        Print(e.Exception.Message)
+        For Each l_Form As Form In Application.OpenForms
+            ReleaseMouse(l_Form)
+        Next
+    End Sub
+
+    Private Shared Sub ReleaseMouse(ByVal i_Control As Control)
+        i_Control.Capture = False
+        For Each l_Child As Control In i_Control.Controls
+            ReleaseMouse(l_Child)
+        Next
+    End Sub
+
     Private Sub TerminateModule()
         Try
             m_Module.Terminate(False)
@@ -147,6 +167,7 @@ Public Class TaskModuleHost
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        RemoveHandler Application.ThreadException, AddressOf ReportException
         For Each l_Stream As Stream In m_Streams.Values
             l_Stream.Dispose()
         Next
