@@ -94,6 +94,7 @@ Public Class ActiveXRegistrationTests
         File.WriteAllText(l_Text, "not a library")
         Dim l_Ex = Assert.Throws(Of ApplicationException)(Sub() ActiveXRegistration.RegisterDLL(l_Text))
         Assert.True(HasReference(l_Ex, "E930+E925"))
+        Assert.Contains(New ComponentModel.Win32Exception(193).Message, l_Ex.Message)
         Assert.True(HasReference(Assert.Throws(Of ApplicationException)(Sub() ActiveXRegistration.RegisterAssemblyWithShell(l_Text)), "E930+E955"))
     End Sub
 

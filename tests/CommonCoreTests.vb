@@ -130,12 +130,50 @@ Public Class CommonCoreTests
         Assert.EndsWith("B", Common.Core.Common.GetFreeSpace(Path.GetPathRoot(l_To)))
     End Sub
 
+    ''' <summary>
+    ''' Copies of sleep under names of the test's own, so that no other program's process is ended.
+    ''' </summary>
+    Private Shared Function CopyOfSleep(ByVal i_Folder As String) As String
+        Dim l_FileName As String = Path.Combine(i_Folder, "sleep-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        File.Copy("/bin/sleep", l_FileName)
+        Return l_FileName
+    End Function
+
     <Fact>
-    Public Sub KillProcessesByFileName_EndsThem()
-        Dim l_Process As Process = Process.Start("sleep", "60")
-        Threading.Thread.Sleep(200)
-        Common.Core.Common.KillProcessesByFileName("sleep")
-        Assert.True(l_Process.WaitForExit(5000))
+    Public Sub KillProcessesByFileName_EndsThoseOfThatNameOnly()
+        Dim l_Folder As String = TestFolder.Create()
+        Dim l_Name As String = CopyOfSleep(l_Folder), l_OtherName As String = CopyOfSleep(l_Folder)
+        Dim l_Processes() As Process = {Process.Start(l_Name, "60"), Process.Start(l_Name, "60")}
+        Dim l_Other As Process = Process.Start(l_OtherName, "60")
+        Try
+            Threading.Thread.Sleep(200)
+            Common.Core.Common.KillProcessesByFileName(Path.GetFileName(l_Name))
+            Assert.True(l_Processes(0).WaitForExit(5000) And l_Processes(1).WaitForExit(5000))
+            Assert.False(l_Other.HasExited)
+        Finally
+            l_Other.Kill()
+        End Try
+    End Sub
+
+    Public Class RemoteEcho
+        Inherits MarshalByRefObject
+        Public Function Echo(ByVal i_Text As String) As String
+            Return i_Text & " from " & Process.GetCurrentProcess().Id
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub RemotingChannel_AnObjectPublishedOnItAnswers()
+        Dim l_Listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l_Listener.Start()
+        Dim l_Port As Integer = CType(l_Listener.LocalEndpoint, Net.IPEndPoint).Port
+        l_Listener.Stop()
+
+        Common.Core.Common.InitializeRemotingChannel(l_Port, "RALVONO.Tests")
+        Runtime.Remoting.RemotingConfiguration.RegisterWellKnownServiceType(GetType(RemoteEcho), "Echo", Runtime.Remoting.WellKnownObjectMode.Singleton)
+        Dim l_Echo As RemoteEcho = CType(Activator.GetObject(GetType(RemoteEcho), "tcp://127.0.0.1:" & l_Port & "/Echo"), RemoteEcho)
+        Assert.True(Runtime.Remoting.RemotingServices.IsTransparentProxy(l_Echo))
+        Assert.Equal("hello from " & Process.GetCurrentProcess().Id, l_Echo.Echo("hello"))
     End Sub
 
     <Fact>

@@ -1452,7 +1452,7 @@ Partial Public Class Common
         '  with another, so that you don't get errors in the log.
         If Runtime.Remoting.Channels.ChannelServices. _
             GetChannel(l_TcpChannel.ChannelName) Is Nothing Then
-            Runtime.Remoting.Channels.ChannelServices.RegisterChannel(l_TcpChannel, True)
+            Runtime.Remoting.Channels.ChannelServices.RegisterChannel(l_TcpChannel, TypeOf l_TcpChannel Is Runtime.Remoting.Channels.ISecurableChannel)
         End If ' If ChannelServices...
 
         If Not Runtime.Remoting.Lifetime.LifetimeServices.LeaseTime = TimeSpan.Zero Then

@@ -69,6 +69,7 @@ Public Class Win32
   Public Const WAIT_OBJECT_0 As Integer = 0
   Public Const WAIT_TIMEOUT As Integer = &H102
   Public Const STILL_ACTIVE As Integer = &H103
+  Private Const ERROR_BAD_EXE_FORMAT As Integer = 193
 
   Public Structure SECURITY_ATTRIBUTES
     Dim nLength As Integer
@@ -106,12 +107,22 @@ Public Class Win32
   End Function
 
   ''' <summary>
-  ''' Loads the .NET assembly i_FileName. Returns its module handle, or 0 when it can't be loaded.
+  ''' Sets the error that Marshal.GetLastWin32Error answers next, as Windows does for a failed
+  ''' call; Mono keeps Marshal's setter for it internal.
+  ''' </summary>
+  Private Shared Sub SetLastError(ByVal i_Error As Integer)
+    GetType(Marshal).GetMethod("SetLastWin32Error", BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).Invoke(Nothing, New Object() {i_Error})
+  End Sub
+
+  ''' <summary>
+  ''' Loads the .NET assembly i_FileName. Returns its module handle, or 0 with the last error
+  ''' ERROR_BAD_EXE_FORMAT when it can't be loaded.
   ''' </summary>
   Public Shared Function LoadLibrary(ByVal i_FileName As String) As Integer
     Try
       Return AddHandle(Assembly.LoadFrom(i_FileName))
     Catch ex As Exception
+      SetLastError(ERROR_BAD_EXE_FORMAT)
       Return 0
     End Try
   End Function
@@ -267,7 +278,12 @@ Public Class Win32
     Try
       io_Entry.FileName = l_Process.MainModule.ModuleName
     Catch ex As Exception
-      io_Entry.FileName = l_Process.ProcessName
+      Try
+        io_Entry.FileName = l_Process.ProcessName
+      Catch ex2 As InvalidOperationException
+        ' A process that has ended since the snapshot has no file name to match.
+        io_Entry.FileName = String.Empty
+      End Try
     End Try
     Return 1
   End Function
