@@ -70,7 +70,8 @@ Public Class RecordingModuleTests
                 FormDriver.Find(Of Button)(i_Form, "btnClose").PerformClick()
             End Sub)
         Using l_Run As New HostedModule(l_Folder, GetType(InProcess.TaskRecordingPlayerInterfaceObject), TaskModuleCommand.PlayTaskRecording, l_RecordingID)
-            Assert.True(l_Run.Host.Terminated)
+            Assert.Contains(l_Run.Lines(), Function(i_Line) i_Line.StartsWith("host: CloseTaskRecording " & l_RecordingID.ToString()))
+            Assert.Contains("host: Terminate", l_Run.Lines())
         End Using
 
         Dim l_Duration As Double = Frames(l_Folder, l_RecordingID)(1)(0) / 1000.0
@@ -95,6 +96,7 @@ Public Class RecordingModuleTests
             Sub(i_Form)
                 Dim l_Number As RALVONOTextBox = FormDriver.Find(Of RALVONOTextBox)(i_Form, "ctlFrameNumber"), l_Total As RALVONOTextBox = FormDriver.Find(Of RALVONOTextBox)(i_Form, "ctlTotalFrames")
                 Dim l_Remove As RALVONORoundedButton = FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnRemoveFrame")
+                l_Totals.Add(FormDriver.Find(Of RoundedArea)(i_Form, "RoundedAreaBackdrop").Caption)
                 l_Totals.Add(l_Total.Text)
                 l_Number.Text = "3"
                 l_Error = Record.Exception(Sub() FormDriver.Raise(l_Remove, "OnClick", EventArgs.Empty))
@@ -110,11 +112,11 @@ Public Class RecordingModuleTests
                 FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnClose").Go()
             End Sub)
         Using l_Run As New HostedModule(l_Folder, GetType(InProcess.TaskRecordingEditorInterfaceObject), TaskModuleCommand.EditTaskRecording, l_RecordingID)
-            Assert.True(l_Run.Host.Terminated)
+            Assert.Contains("host: Terminate", l_Run.Lines())
         End Using
 
         Assert.Equal("Invalid frame index.", l_Error.InnerException.Message)
-        Assert.Equal(New String() {"3", "2"}, l_Totals.ToArray())
+        Assert.Equal(New String() {"Task Recording Editor [Recording of Task " & l_TaskID.ToString().Substring(0, 8) & "]", "3", "2"}, l_Totals.ToArray())
         ' Frame 1 is gone and the last frame moved up by the gap it leaves.
         Dim l_Closed As Integer = l_Before(2)(0) - (l_Before(1)(0) - l_Before(0)(0))
         Assert.Equal(New Integer()() {New Integer() {l_Before(0)(0), 1}, New Integer() {l_Closed, 5}}, Frames(l_Folder, l_RecordingID))

@@ -26,17 +26,17 @@ Public Class TouchscreenControlsTests
         Using l_Box As New frmCustomMsgBox()
             Dim l_Visible() As String = Nothing
             Dim l_Icon As Image = Nothing
-            l_Box.Buttons = enmMessageBoxButtons.Yes_No
+            l_Box.Buttons = enmMessageBoxButtons.Abort_Retry_Ignore
             l_Box.Icons = MessageBoxIcon.Question
-            l_Box.MessageText = "Save the task?"
+            l_Box.MessageText = "The disk is not ready."
             FormDriver.WhenShown(Of frmCustomMsgBox)(Sub(i_Box)
                                                          l_Visible = VisibleButtons(i_Box)
                                                          l_Icon = FormDriver.Find(Of PictureBox)(i_Box, "picIcon").Image
-                                                         FormDriver.Find(Of RALVONORoundedButton)(i_Box, "btnYes").Go()
+                                                         FormDriver.Find(Of RALVONORoundedButton)(i_Box, "btnAbort").Go()
                                                      End Sub)
 
-            Assert.Equal(enmMessageBoxResult.Yes, l_Box.ShowDialog())
-            Assert.Equal(New String() {"btnYes", "btnNo"}, l_Visible)
+            Assert.Equal(enmMessageBoxResult.Abort, l_Box.ShowDialog())
+            Assert.Equal(New String() {"btnRetry", "btnAbort", "btnIgnore"}, l_Visible)
             Assert.NotNull(l_Icon)
         End Using
     End Sub
@@ -366,6 +366,11 @@ Public Class TouchscreenControlsTests
 
         l_Panel.LayoutControl()
         Assert.Equal(300 - 32 - ErrorMarkerWidth, l_Panel.Label.Width)
+
+        ' A right-aligned box sits 3 px right of its label and ends at the panel's right edge.
+        Dim l_Right As New RALVONOAutoLayoutRightCheckBoxPanel(300, RALVONOAutoLayoutRightCheckBoxPanel.Align.Right, 100, "Show results", False)
+        Assert.Equal(l_Right.Label.Right + 3, l_Right.CheckBox.Left)
+        Assert.Equal(300, l_Right.CheckBox.Right)
     End Sub
 
     <Fact>

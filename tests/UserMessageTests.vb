@@ -33,7 +33,7 @@ Public Class UserMessageTests
         Assert.Equal("A method could not be found: Foo.Bar.", l_Text)
         Parse(UserMessage.ExceptionToUserMessage(New TypeLoadException("T")), l_Reference, l_Text)
         Assert.Equal("E904", l_Reference)
-        Parse(UserMessage.ExceptionToUserMessage(New Runtime.InteropServices.COMException("x", &H800A0044)), l_Reference, l_Text)
+        Parse(UserMessage.ExceptionToUserMessage(New Runtime.InteropServices.COMException("x", &H800A0046)), l_Reference, l_Text)
         Assert.Equal("E974", l_Reference)
         Assert.Equal("outer." & Environment.NewLine & Environment.NewLine & "Inner.", UserMessage.ExceptionToUserMessage(New Exception("outer", New Exception("Inner"))))
     End Sub

@@ -1955,9 +1955,9 @@ Public Class RALVONOAutoLayoutControls
 
       If m_AlignCheckBox = Align.Right Then
         If m_LeaveRoomForErrorMarker Then
-          Me.Label.Width = Me.Width - Me.CheckBox.Width + 3 - ErrorMarkerWidth
+          Me.Label.Width = Me.Width - Me.CheckBox.Width - 3 - ErrorMarkerWidth
         Else
-          Me.Label.Width = Me.Width - Me.CheckBox.Width + 3
+          Me.Label.Width = Me.Width - Me.CheckBox.Width - 3
         End If
       End If
 

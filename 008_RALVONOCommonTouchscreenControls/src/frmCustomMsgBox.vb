@@ -251,8 +251,14 @@ Public Class frmCustomMsgBox
       Me.SetButtonVisible(Me.btnNoToall, True)
     End If
 
+    If (m_mbbButtons And enmMessageBoxButtons.Abort) <> 0 Then
+      Me.SetButtonVisible(Me.btnAbort, True)
+    End If
     If (m_mbbButtons And enmMessageBoxButtons.Retry) <> 0 Then
       Me.SetButtonVisible(Me.btnRetry, True)
+    End If
+    If (m_mbbButtons And enmMessageBoxButtons.Ignore) <> 0 Then
+      Me.SetButtonVisible(Me.btnIgnore, True)
     End If
 
     If (m_mbbButtons And enmMessageBoxButtons.CreateNew) <> 0 Then

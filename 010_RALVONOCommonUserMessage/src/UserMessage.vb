@@ -320,7 +320,7 @@ ByRef o_strMessage As String) As Boolean
             l_HResult = l_comexception.ErrorCode
 
             ' The hex literal is a signed Integer, which matches the signed ErrorCode.
-            If l_HResult = &H800A0044 Then
+            If l_HResult = &H800A0046 Then
                 l_strLocal = CreateUserMessage("E974")
             Else
                 l_strLocal = CreateUserMessage("E907", CommonHResults.HResultToString(l_comexception.ErrorCode))

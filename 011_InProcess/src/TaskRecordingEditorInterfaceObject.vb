@@ -69,6 +69,7 @@ Public Class TaskRecordingEditorInterfaceObject
 			Using m_Dialog
 
 				LoadCurrentTaskRecordingFromHost()
+				m_Dialog.SetCaption()
 
 				Dim DialogResult As DialogResult = m_Dialog.Go(New RALVONO.Common.Base.Win32Window(ParentWindowHandle))
 

@@ -118,13 +118,15 @@ Public Class frmTaskRecordingPlayer
 #Region "Event handlers"
     ''' <summary>
     ''' While playing, the close is cancelled and turned into a stop request. Completed closes the
-    ''' form once the engine thread has finished.
+    ''' form once the engine thread has finished. Otherwise the recording is closed at the host.
     ''' </summary>
     Private Sub frmTaskRecordingPlayer_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If Engine_IsPlaying Then
             m_StopRequested = True
             m_CloseRequested = True
             e.Cancel = True
+        Else
+            CloseTaskRecording()
         End If
     End Sub
 
