@@ -22,7 +22,7 @@ Public Class InProcessTests
                                                           End Sub)
         Using l_Run As New HostedModule(i_DataFolder, GetType(InProcess.TaskEditorInterfaceObject), TaskModuleCommand.CreateTask, i_TaskID)
             Assert.True(l_Run.Started, l_Run.Output.ToString())
-            Assert.True(l_Run.Host.Terminated)
+            Assert.Contains("host: Terminate", l_Run.Lines())
         End Using
     End Sub
 
@@ -59,7 +59,7 @@ Public Class InProcessTests
                      File.ReadAllBytes(Path.Combine(TaskFolder(l_Folder, l_TaskID), "version1.bin")))
 
         Using l_Run As HostedModule = RunTask(l_Folder, l_TaskID, 0, "3", "5")
-            Assert.True(l_Run.Host.Terminated)
+            Assert.Contains("host: Terminate", l_Run.Lines())
             Assert.Contains(l_Run.Lines(), Function(i_Line) i_Line.StartsWith("host: SetTaskRecordingImage ") AndAlso i_Line.EndsWith("format cf6dd4d0-34e1-4ad9-bd6d-8e963c451cb9"))
         End Using
 
@@ -106,7 +106,7 @@ Public Class InProcessTests
                                                               FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnOK").Go()
                                                           End Sub)
         Using l_Run As New HostedModule(l_Folder, GetType(InProcess.TaskEditorInterfaceObject), TaskModuleCommand.EditTask, l_TaskID)
-            Assert.True(l_Run.Host.Terminated)
+            Assert.Contains("host: Terminate", l_Run.Lines())
         End Using
         Assert.Equal("Task Editor [Task " & l_TaskID.ToString().Substring(0, 8) & "] 5", l_Shown)
         Assert.Equal(BitConverter.GetBytes(7), File.ReadAllBytes(Path.Combine(TaskFolder(l_Folder, l_TaskID), "version2.bin")).Skip(16))
@@ -122,7 +122,7 @@ Public Class InProcessTests
                                                               FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnCancel").Go()
                                                           End Sub)
         Using l_Run As New HostedModule(l_Folder, GetType(InProcess.TaskRunnerInterfaceObject), TaskModuleCommand.RunTask, l_TaskID)
-            Assert.True(l_Run.Host.Terminated)
+            Assert.Contains("host: Terminate", l_Run.Lines())
         End Using
         Assert.IsType(Of InvalidCastException)(l_Error.InnerException)
         ' No attempt: nothing reached the host, not even a recording or the status.
@@ -132,13 +132,14 @@ Public Class InProcessTests
 
     <Fact>
     Public Sub Main_ShowsTheRunnerWithoutAHost()
-        Dim l_Caption As String = Nothing
+        Dim l_Shown As String = Nothing
         FormDriver.WhenShown(Of InProcess.frmTaskRunner)(Sub(i_Form)
-                                                              l_Caption = i_Form.Text
+                                                              l_Shown = i_Form.Text & " [" & FormDriver.Find(Of RALVONOTextBox)(i_Form, "ctlEnteredValue").Text & "]"
                                                               FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnCancel").Go()
                                                           End Sub)
         InProcess.clsMain.Main()
-        Assert.NotNull(l_Caption)
+        ' The designer's caption and an empty entry: no task was loaded and no caption set.
+        Assert.Equal("frmTaskRunner []", l_Shown)
     End Sub
 
 End Class

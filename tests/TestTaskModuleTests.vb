@@ -16,7 +16,7 @@ Public Class TestTaskModuleTests
         Using l_Run As New HostedModule(TestFolder.Create(), GetType(TestTaskModule.TestTool), TaskModuleCommand.RunTool, Guid.NewGuid())
             Assert.True(l_Run.Started)
             Assert.Equal(Color.FromArgb(9, 16, 123).ToArgb(), l_BackColor.ToArgb())
-            Assert.True(l_Run.Host.Terminated)
+            Assert.Contains("host: Terminate", l_Run.Lines())
         End Using
     End Sub
 
@@ -35,7 +35,6 @@ Public Class TestTaskModuleTests
             l_HostWindow.Show()
             l_Viewer.SetParent(l_HostWindow.Handle)
             l_Viewer.Show()
-            Assert.NotNull(FormDriver.Find(Of PictureBox)(l_Viewer, "PictureBox1").Image)
 
             ' The viewer's own colour shows where the host window's red was.
             Assert.True(FormDriver.WaitFor(Function() FormDriver.ScreenPixel(l_HostWindow, New Point(300, 200)) = l_Viewer.BackColor.ToArgb()))

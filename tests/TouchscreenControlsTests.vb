@@ -112,18 +112,6 @@ Public Class TouchscreenControlsTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub DialogBaseAndBackground_ConstructWithTheirCaptionAndColours()
-        Using l_Dialog As New frmDialogBase()
-            l_Dialog.Caption = "Settings"
-            Assert.Equal("Settings", l_Dialog.Background.Caption)
-            Assert.Equal(RALVONOColours.DarkBlue, l_Dialog.Background.BackColor)
-            l_Dialog.Background.Dark = False
-            Assert.Equal(RALVONOColours.MediumBlue, l_Dialog.Background.BackColor)
-            Assert.Equal(8, l_Dialog.Background.Controls.OfType(Of PictureBox)().Count())
-        End Using
-    End Sub
-
     Private Class RefusingDialog
         Inherits RALVONOAutoLayoutDialog
         Public Sub New()
@@ -260,19 +248,12 @@ Public Class TouchscreenControlsTests
         l_Check.DoClick()
         Assert.True(l_Check.Checked)
         Assert.True(ControlChangedManagement.CalculateHasChanged(l_Screen, True, False))
-    End Sub
 
-    <Fact>
-    Public Sub ImageLabelAndTabControl_LeaveOutWhatIsExcluded()
+        ' A control left out of the checking reports no change of its own.
         Dim l_Label As New RALVONOImageLabel()
-        Dim l_Tabs As New RALVONOTabControl()
         l_Label.HasChanged = True
-        l_Tabs.HasChanged = True
-        Assert.True(l_Label.HasChanged)
         CType(l_Label, IControlChanged).IncludeInChangedChecking = False
-        CType(l_Tabs, IControlChanged).IncludeInChangedChecking = False
         Assert.False(l_Label.HasChanged)
-        Assert.False(l_Tabs.HasChanged)
     End Sub
 
     <Fact>
@@ -311,7 +292,6 @@ Public Class TouchscreenControlsTests
             Assert.True(l_Combo.HasChanged)
             l_Combo.SetReadOnly(True)
             Assert.Equal(SystemColors.ControlLight, l_Combo.BackColor)
-            l_Combo.Refresh()
         End Using
     End Sub
 

@@ -719,8 +719,10 @@ Partial Public Class Common
     ''' <param name="Control"></param>
     ''' <remarks></remarks>
     Public Shared Sub ClearErrors(ByVal ErrorProvider As ErrorProvider, ByVal Control As Control)
-        'A copy of the list: Mono's ErrorProvider adds an error window to the parent's controls
-        For Each lVCntrl As Control In Control.Controls.Cast(Of Control).ToArray()
+        ' SetError may add its error window to Control's own controls, so a copy of them is walked.
+        Dim lVCntrls(Control.Controls.Count - 1) As Control
+        Control.Controls.CopyTo(lVCntrls, 0)
+        For Each lVCntrl As Control In lVCntrls
             ClearErrors(ErrorProvider, lVCntrl)
             ErrorProvider.SetError(lVCntrl, "")
         Next

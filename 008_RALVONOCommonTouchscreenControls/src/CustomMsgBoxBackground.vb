@@ -39,13 +39,9 @@ Public Class CustomMsgBoxBackground
     Private LightColour As Color
     Private DarkColour As Color
 
-    ''' <summary>
-    ''' InitializeComponent must run before InitBorder, which reads the ILBorder images and the
-    ''' designer size, and after Images is sized, since the designer size raises Resize. Dark
-    ''' shows dark blue, light the medium blue of the designer.
-    ''' </summary>
     Public Sub New()
         MyBase.New()
+        ' Sized first: the designer's size, set in InitializeComponent, raises Resize.
         ReDim Images(7)
 
         'This call is required by the Windows Form Designer.

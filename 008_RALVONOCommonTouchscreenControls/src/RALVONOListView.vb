@@ -182,8 +182,8 @@ Public Class RALVONOListView
         'This call is required by the Windows Form Designer.
         Me.InitializeComponent()
 
-        ' Created after InitializeComponent. Columns returns the base collection, since under
-        ' Mono a second collection keeps its own list of columns.
+        ' Created after InitializeComponent; Columns returns the base collection, not this
+        ' wrapper.
         m_ColumnHeaders = New RALVONOColumnHeaderCollection(Me)
 
         'Add any initialization after the InitializeComponent() call
@@ -488,8 +488,7 @@ Public Class RALVONOListView
         MyBase.OnLayout(levent)
 
         ' Only the first layout or a real size change posts a resize; otherwise every layout
-        ' pass would queue another one. It waits for the window: under Mono, creating it from a
-        ' layout pass during construction throws.
+        ' pass would queue another one. It waits until the window exists.
         If IsHandleCreated AndAlso (m_FirstLayout Or (Not (Me.Width = m_PrevWidth)) Or (Not (Me.Height = m_PrevHeight))) Then
 
             Dim pHandle As IntPtr

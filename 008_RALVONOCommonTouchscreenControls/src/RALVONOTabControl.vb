@@ -41,6 +41,9 @@ Public Class RALVONOTabControl
 #Region "IControlChanged  interface"
 
 	Dim m_HasChanged As Boolean = False
+       ''' <summary>
+       ''' Never changed in this class, so changed-checking always includes this control.
+       ''' </summary>
        Dim m_IncludeInChangedChecking As Boolean = True
 
        Public Property HasChanged() As Boolean Implements RALVONO.Common.Base.IControlChanged.HasChanged

@@ -495,7 +495,7 @@ Public Class Common
 
   Public Shared Sub WriteStringToDebugLogFile(ByVal i_Value As String)
     ' Appends to Debug.log at the root of the system drive, or in the temp folder where there is
-    ' no system folder (Mono). The caller needs write access there.
+    ' no system folder. The caller needs write access there.
     Dim l_Folder As String = Environment.SystemDirectory
     If l_Folder = String.Empty Then
       l_Folder = System.IO.Path.GetTempPath()

@@ -114,11 +114,11 @@ Public Class TaskRecordingEditorInterfaceObject
 
 	End Sub
 
-    Protected Overrides Sub DestroyTaskModule()
-        If (m_Dialog IsNot Nothing) Then
-            m_Dialog.Dispose()
-            m_Dialog = Nothing
-        End If
-    End Sub
+	Protected Overrides Sub DestroyTaskModule()
+		If (m_Dialog IsNot Nothing) Then
+			m_Dialog.Dispose()
+			m_Dialog = Nothing
+		End If
+	End Sub
 
 End Class

@@ -2,6 +2,7 @@ Imports RALVONO.Common.Core
 Imports RALVONO.Common.TouchscreenControls
 Imports System.IO
 Imports RALVONO.Common.Core.Constants
+Imports RALVONO.Common.Core.ErrorHandler
 Imports RALVONO.Common.Core.Types
 Imports RALVONO.Common.Core.Common
 

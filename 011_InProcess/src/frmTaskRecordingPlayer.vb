@@ -6,6 +6,8 @@ Imports RALVONO.Common
 Imports RALVONO.Common.Core
 Imports RALVONO.Common.Base.Streams
 Imports RALVONO.Common.TouchscreenControls
+Imports TaskModuleInterface.Net
+Imports TaskModuleInterface.Net.TaskObjectFactory
 
 Public Class frmTaskRecordingPlayer
 #Region "Data Types"

@@ -183,6 +183,7 @@ Public Class frmTaskRunner
 
     Private Sub SendTaskResultsToHost()
         Dim l_TaskResult As TaskResult
+        Dim l_TaskResultItem As TaskResultItem
         Dim index As Integer
 
         ' Visual Basic Collection indexes start at 1.
@@ -192,7 +193,11 @@ Public Class frmTaskRunner
             ' Writing left the position at the end, so it is rewound for the host to read from the
             ' start.
             RewindStream(l_TaskResult.Stream)
-            Me.InterfaceObject.AddTaskResultItem(New TaskResultItem With {.TypeID = l_TaskResult.TypeID, .Stream = l_TaskResult.Stream, .WasRun = True})
+            l_TaskResultItem = New TaskResultItem
+            l_TaskResultItem.TypeID = l_TaskResult.TypeID
+            l_TaskResultItem.Stream = l_TaskResult.Stream
+            l_TaskResultItem.WasRun = True
+            Me.InterfaceObject.AddTaskResultItem(l_TaskResultItem)
 
         Next index
     End Sub
