@@ -65,6 +65,7 @@ Public Class TaskModuleTests
             AnswerTaskNotSaved("btnYes")
             FormDriver.Find(Of Button)(l_Form, "btnCancel").PerformClick()
             Assert.True(FormDriver.WaitFor(Function() l_Run.Host.Terminated))
+            Assert.Contains("host: Terminate", l_Run.Lines())
         End Using
         Assert.Equal(TaskVersion(5), LastVersion(l_Folder, l_TaskID))
     End Sub
