@@ -539,7 +539,12 @@ Public MustInherit Class TaskModuleInterfaceObject
 		Try
 			m_Host.RequestTerminate()
 		Catch ex As Exception
-			Throw New Exception("Error calling host with RequestTerminate.")
+			If Me.Host Is Nothing Then
+				'The typeLib is not registered so pass to older version
+				m_Host.RequestTerminate()
+			Else
+				Throw New Exception("Error calling host with RequestTerminate.")
+			End If
 		End Try
 	End Sub
 
