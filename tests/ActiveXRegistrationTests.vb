@@ -8,10 +8,11 @@ Imports RALVONO.Common.Core.FileTransactionManagement
 ' GetProcAddress finds these exports.
 Public Class ComServerExports
     Public Shared Registered As Integer
+    Public Shared Result As Integer
 
     Public Shared Function DllRegisterServer() As Integer
         Registered += 1
-        Return 0
+        Return Result
     End Function
 
     Public Shared Function DllUnregisterServer() As Integer
@@ -38,6 +39,17 @@ Public Class ActiveXRegistrationTests
         Assert.Equal(l_Before + 1, ComServerExports.Registered)
         ActiveXRegistration.Unregister(l_Dll, enmActiveXRegistrationModuleType.COM)
         Assert.Equal(l_Before, ComServerExports.Registered)
+
+        ' A routine that returns a failure code fails the registration.
+        ComServerExports.Result = &H80004005
+        Try
+            Dim l_Ex = Assert.Throws(Of ApplicationException)(Sub() ActiveXRegistration.Register(l_Dll, enmActiveXRegistrationModuleType.COM))
+            Assert.True(HasReference(l_Ex, "E930"))
+            Assert.Contains("0x80004005", l_Ex.Message)
+        Finally
+            ComServerExports.Result = 0
+            ComServerExports.Registered = l_Before
+        End Try
     End Sub
 
     <Fact>

@@ -291,6 +291,14 @@ Public Class ActiveXRegistration
 
             End If
 
+            ''the routine returns S_OK (0) as the thread's exit code when it succeeds
+            GetExitCodeThread(threadhandle, processresult)
+            If Not processresult = 0 Then
+                Throw New ApplicationException( _
+                    tempname & " failed in library '" & i_FileName & "': " & _
+                    Win32.CommonHResults.HResultToString(processresult))
+            End If
+
         Finally
             ' Both zero checks skip handles that were never obtained, because an earlier step
             ' threw before they were set.

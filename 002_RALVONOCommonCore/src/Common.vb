@@ -550,7 +550,7 @@ Partial Public Class Common
         ElseIf i_NumBytes < 1024 Then
             Return String.Format("{0:#,##0}", i_NumBytes) + " bytes"
 
-        ElseIf i_NumBytes < 102400 Then
+        ElseIf i_NumBytes < 1048576 Then
             Dim lng As Double = CDbl(i_NumBytes) / 1024
             Return String.Format("{0:#,##0.0}", lng) + " KB"
 
@@ -602,19 +602,19 @@ Partial Public Class Common
 
     End Function
 
-    'Get the name of the executing assembly
+    'Get the name of the application's executable
     Private Shared Function GetApplicationExeName() As String
         Try
-            Return Assembly.GetExecutingAssembly.GetName.Name
+            Return Assembly.GetEntryAssembly.GetName.Name
         Catch ex As Exception
             Return "Unknown"
         End Try
     End Function
 
-    'Get the version of the executing assembly
+    'Get the version of the application's executable
     Public Shared Function GetApplicationVersion() As String
         Try
-            Return Assembly.GetExecutingAssembly.GetName.Version.ToString
+            Return Assembly.GetEntryAssembly.GetName.Version.ToString
         Catch ex As Exception
             Return "Unknown"
         End Try
@@ -1413,7 +1413,7 @@ Partial Public Class Common
         local_Properties("name") = i_PortName
         local_Properties("machineName") = "localhost"
         local_Properties("bindTo") = Net.IPAddress.Loopback.ToString()
-        local_Properties("typeFilterLevel") = Runtime.Serialization.Formatters.TypeFilterLevel.Full
+        local_Properties("typeFilterLevel") = Runtime.Serialization.Formatters.TypeFilterLevel.Low
 
         Dim l_ClientProvider As Runtime.Remoting.Channels.BinaryClientFormatterSinkProvider
         Dim l_ServerProvider As Runtime.Remoting.Channels.BinaryServerFormatterSinkProvider
@@ -1426,7 +1426,7 @@ Partial Public Class Common
             l_ClientProvider = New Runtime.Remoting.Channels.BinaryClientFormatterSinkProvider()
             l_ServerProvider = New Runtime.Remoting.Channels.BinaryServerFormatterSinkProvider()
             l_ServerProvider.TypeFilterLevel = _
-              Runtime.Serialization.Formatters.TypeFilterLevel.Full
+              Runtime.Serialization.Formatters.TypeFilterLevel.Low
 
             Try
                 l_TcpChannel = New Runtime.Remoting.Channels.Tcp.TcpChannel(local_Properties, _

@@ -307,10 +307,14 @@ Public Class DataAccessManager
                 m_FileTransactionManager.RollbackTransaction()
             Finally
                 ' In Finally so the SQL transaction is rolled back and the connection closed even
-                ' if the file rollback throws; that exception still reaches the caller.
-                m_Transaction.Rollback()
-                m_Transaction = Nothing
-                CloseConnection()
+                ' if the file rollback throws; that exception still reaches the caller. The
+                ' connection is closed even if the SQL rollback throws as well.
+                Try
+                    m_Transaction.Rollback()
+                Finally
+                    m_Transaction = Nothing
+                    CloseConnection()
+                End Try
             End Try
         End If
 

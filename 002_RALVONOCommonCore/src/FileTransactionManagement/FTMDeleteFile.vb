@@ -66,16 +66,16 @@ Namespace FileTransactionManagement
     Public Overrides Sub Rollback()
 
       ' Later actions may have put a new file at the original path. It is removed first because
-      ' File.Move does not overwrite, so the move back would otherwise fail.
-      If File.Exists(m_OriginalFolderAndFileName) Then
+      ' File.Move does not overwrite, so the move back would otherwise fail. If Process never moved
+      ' the file, the original is still in place and is kept.
+      If File.Exists(m_TemporaryFolderAndFileName) AndAlso File.Exists(m_OriginalFolderAndFileName) Then
         m_FileTransactionManager.DebugFTM("FTMDeleteFile - Rollback: Deleting '" & m_OriginalFolderAndFileName & "'")
 
         Base.Common.SetFileReadWrite(m_OriginalFolderAndFileName)
         File.Delete(m_OriginalFolderAndFileName)
       End If
 
-      ' If Process never moved the file, there is nothing in the temp folder and nothing is
-      ' restored.
+      ' If Process never moved the file, there is nothing in the temp folder to restore.
       If File.Exists(m_TemporaryFolderAndFileName) Then
         m_FileTransactionManager.DebugFTM("FTMDeleteFile - Rollback: Moving '" & m_TemporaryFolderAndFileName & "' to '" & m_OriginalFolderAndFileName & "'")
 
