@@ -106,6 +106,13 @@ Public Class TaskModuleTests
             Assert.True(l_Run.CloseAndWaitForTerminate(l_Form))
         End Using
         Assert.Equal(TaskVersion(12), LastVersion(l_Folder, l_TaskID))
+
+        ' The host's own Terminate after an edit offers the same, and Yes saves.
+        Using l_Run As New HostedModule(l_Folder, GetType(TaskEditor.TaskEditorInterfaceObject), TaskModuleCommand.EditTask, l_TaskID)
+            FormDriver.Find(Of TextBox)(l_Run.Form(Of TaskEditor.frmMain)(), "ctlRequiredInputValue").Text = "13"
+            AnswerTaskNotSaved("btnYes")
+        End Using
+        Assert.Equal(TaskVersion(13), LastVersion(l_Folder, l_TaskID))
     End Sub
 
     <Fact>

@@ -89,10 +89,11 @@ Public Class frmMain
 
     Friend Sub Terminate()
         ' Set before Close so FormClosing lets the window close instead of asking the host again.
+        ' The task and interface object are cleared after Close, whose save prompt still uses them.
         m_TerminateCalled = True
+        Me.Close()
         m_Task = Nothing
         m_InterfaceObject = Nothing
-        Me.Close()
     End Sub
 
     ''' <summary>
