@@ -29,6 +29,8 @@ Public Class TestTool
                 ' Only command 9 is handled; any other value throws.
                 Case 9
                     Dim hostColor As Integer
+                    ' The form that an earlier Go showed is released before a new one takes its place.
+                    If m_frmTestTool IsNot Nothing Then m_frmTestTool.Dispose()
                     m_frmTestTool = New frmTestTool
                     m_Host.GetColor(ColorType.Background, hostColor)
                     m_frmTestTool.SetColor(hostColor)
