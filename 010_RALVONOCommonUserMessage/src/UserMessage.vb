@@ -150,11 +150,13 @@ ByRef o_strMessage As String) As Boolean
                 ' get parameter count
                 ' check number of parameters matches number expected by user message
                 Dim parameterLength As Integer = 0
-                ' Every "{" counts, so a doubled "{{" counts twice. "File {0} in {1}" needs
-                ' exactly two parameters.
-                For Each fromxyz In userMessageTemplate
+                Dim parameterNumbers As New List(Of String)
+                ' Each placeholder number counts once, and an escaped "{{" not at all. "File {0} in
+                ' {1}" and "{0} and {1} or {0}" need exactly two parameters.
+                For Each placeholder As RegularExpressions.Match In RegularExpressions.Regex.Matches(userMessageTemplate.Replace("{{", ""), "\{(\d+)")
 
-                    If fromxyz = "{" Then
+                    If Not parameterNumbers.Contains(placeholder.Groups(1).Value) Then
+                        parameterNumbers.Add(placeholder.Groups(1).Value)
                         parameterLength += 1
                     End If
 
