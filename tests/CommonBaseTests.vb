@@ -203,6 +203,10 @@ Public Class CommonBaseTests
         Dim l_Cancelled As String = Path.Combine(l_Folder, "cancelled.bin")
         Assert.Throws(Of CancelException)(Sub() StreamMethods.CopyFile(l_Source, l_Cancelled, Sub(i_Done As Long, ByRef o_Cancel As Boolean) o_Cancel = True))
         Assert.False(File.Exists(l_Cancelled))
+
+        ' A source that can't be opened leaves the target that was there before.
+        Assert.Throws(Of FileNotFoundException)(Sub() StreamMethods.CopyFile(Path.Combine(l_Folder, "missing.bin"), l_Target))
+        Assert.True(File.Exists(l_Target))
     End Sub
 
 #End Region
@@ -226,6 +230,13 @@ Public Class CommonBaseTests
         Assert.Equal("(NULL)", Common.Base.Common.PrepareGUIDsForDB(Nothing))
         Assert.Equal("'2024-03-01 15:04:05'", Common.Base.Common.PrepareDateTimeForDB(New Date(2024, 3, 1, 15, 4, 5)))
         Assert.Equal("NULL", Common.Base.Common.PrepareDateForDB(Nothing))
+        Dim l_Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal("1.5", Common.Base.Common.PrepareSingleForDB(1.5F))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = l_Culture
+        End Try
         Dim l_Ex = Assert.Throws(Of ApplicationException)(Function() Common.Base.Common.PrepareGUIDForDB(l_ID, Common.Base.Common.enmPrepareGUIDForDB.None))
         Assert.True(UserMessages.UserMessageContainsGivenReference(l_Ex.Message, "P918"))
     End Sub

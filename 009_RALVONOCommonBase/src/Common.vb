@@ -377,7 +377,8 @@ Public Class Common
       Return ("NULL")
     End If
 
-    Return (i.ToString())
+    ' SQL takes a point as the decimal separator, whatever the process culture.
+    Return (i.ToString(Globalization.CultureInfo.InvariantCulture))
   End Function
 
   Public Shared Function PrepareIntegerForDB(ByVal i As Integer) As String

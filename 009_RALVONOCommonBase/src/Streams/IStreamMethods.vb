@@ -196,6 +196,8 @@ Public Class GALDETRAMemoryStream
       Case Else
         Throw New ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.P918, "SeekOrigin", ""))
     End Select
+
+    Return (m_Position)
   End Function
 
   Public Overrides Function Read(<Out(), [In]()> ByVal i_Buffer() As Byte, ByVal i_Offset As Integer, ByVal i_Count As Integer) As Integer

@@ -38,7 +38,16 @@ Namespace Streams
 #Region " Basic Loads / Saves "
 
         Public Shared Sub StreamLoad_Block(ByVal i_Stream As Stream, ByVal o_pBuffer As Byte(), ByVal i_Size As Integer)
-            i_Stream.Read(o_pBuffer, 0, i_Size)
+            Dim l_Done As Integer = 0
+            Dim l_ActualLength As Integer
+
+            ' A stream may return fewer bytes than asked for; read on until the block is full or
+            ' the stream ends.
+            Do While l_Done < i_Size
+                l_ActualLength = i_Stream.Read(o_pBuffer, l_Done, i_Size - l_Done)
+                If l_ActualLength = 0 Then Exit Do
+                l_Done += l_ActualLength
+            Loop
         End Sub
 
         Public Shared Sub StreamSave_Block(ByVal i_Stream As Stream, ByVal i_pBuffer As Byte(), ByVal i_Size As Integer)
@@ -625,7 +634,8 @@ Namespace Streams
                     l_FromStream.Close()
                 End Try
             Catch
-                If File.Exists(i_ToFolderAndFileName) Then
+                ' Only a target that this copy created is removed.
+                If l_ToStream IsNot Nothing AndAlso File.Exists(i_ToFolderAndFileName) Then
                     File.Delete(i_ToFolderAndFileName)
                 End If
 
@@ -771,7 +781,8 @@ Namespace Streams
         End Sub
 
         Public Shared Function OpenFile(ByVal i_FileName As String, ByVal i_FileAccess As FileAccess) As FileStream
-            CheckFile(i_FileName, True)
+            ' A file opened only to read keeps its read-only attribute.
+            CheckFile(i_FileName, i_FileAccess <> FileAccess.Read)
 
             'FileShare.ReadWrite so a File Watcher Utility can open the File.
             Return New FileStream(i_FileName, FileMode.Open, i_FileAccess, FileShare.ReadWrite)
