@@ -51,6 +51,19 @@ Public Class InProcessTests
         Return l_Run
     End Function
 
+    ' A host whose window is open on the task or recording runs the command twice on one new
+    ' interface object, and i_Answer ends the dialog each time.
+    Friend Shared Sub GoTwice(Of T As Form)(ByVal i_DataFolder As String, ByVal i_CurrentID As Guid, ByVal i_Module As ITaskModule, ByVal i_Command As TaskModuleCommand, ByVal i_Answer As Action(Of T))
+        ' The editor does not configure: its Go fails and leaves the host's window open.
+        Using l_Run As New HostedModule(i_DataFolder, GetType(InProcess.TaskEditorInterfaceObject), TaskModuleCommand.ConfigureTaskModule, i_CurrentID)
+            i_Module.SetHost(l_Run.Host)
+            For l_Time As Integer = 1 To 2
+                FormDriver.WhenShown(i_Answer)
+                i_Module.Go(i_Command, Nothing, Nothing)
+            Next
+        End Using
+    End Sub
+
     <Fact>
     Public Sub CreateAndRun_TheHostHoldsTheRecordingResultsAndStatus()
         Dim l_Folder As String = TestFolder.Create(), l_TaskID As Guid = Guid.NewGuid()
@@ -108,23 +121,34 @@ Public Class InProcessTests
         Using l_Run As New HostedModule(l_Folder, GetType(InProcess.TaskEditorInterfaceObject), TaskModuleCommand.EditTask, l_TaskID)
             Assert.Contains("host: Terminate", l_Run.Lines())
         End Using
+        ' Each Go of one interface object shows a new dialog: the second saves 9 as well.
+        GoTwice(Of InProcess.frmTaskEditor)(l_Folder, l_TaskID, New InProcess.TaskEditorInterfaceObject(), TaskModuleCommand.EditTask,
+                                            Sub(i_Form)
+                                                FormDriver.Find(Of RALVONOTextBox)(i_Form, "ctlRequiredInputValue").Text = "9"
+                                                FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnOK").Go()
+                                            End Sub)
         Assert.Equal("Task Editor [Task " & l_TaskID.ToString().Substring(0, 8) & "] 5", l_Shown)
         Assert.Equal(BitConverter.GetBytes(7), File.ReadAllBytes(Path.Combine(TaskFolder(l_Folder, l_TaskID), "version2.bin")).Skip(16))
+        Assert.Equal(BitConverter.GetBytes(9), File.ReadAllBytes(Path.Combine(TaskFolder(l_Folder, l_TaskID), "version4.bin")).Skip(16))
     End Sub
 
     <Fact>
-    Public Sub EmptyGuess_FailsBeforeAnAttemptIsCounted()
+    Public Sub EmptyGuess_IsRejectedBeforeAnAttemptIsCounted()
         Dim l_Folder As String = TestFolder.Create(), l_TaskID As Guid = Guid.NewGuid()
         CreateTask(l_Folder, l_TaskID, "5")
-        Dim l_Error As Exception = Nothing
+        Dim l_Message As String = Nothing
         FormDriver.WhenShown(Of InProcess.frmTaskRunner)(Sub(i_Form)
-                                                              l_Error = Record.Exception(Sub() FormDriver.Raise(FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnGuess"), "OnClick", EventArgs.Empty))
+                                                              FormDriver.WhenShown(Of frmCustomMsgBox)(Sub(i_Box)
+                                                                                                           l_Message = i_Box.MessageText
+                                                                                                           FormDriver.Find(Of RALVONORoundedButton)(i_Box, "btnOK").Go()
+                                                                                                       End Sub)
+                                                              FormDriver.Raise(FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnGuess"), "OnClick", EventArgs.Empty)
                                                               FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnCancel").Go()
                                                           End Sub)
         Using l_Run As New HostedModule(l_Folder, GetType(InProcess.TaskRunnerInterfaceObject), TaskModuleCommand.RunTask, l_TaskID)
             Assert.Contains("host: Terminate", l_Run.Lines())
         End Using
-        Assert.IsType(Of InvalidCastException)(l_Error.InnerException)
+        Assert.Equal("Please enter a number.", l_Message)
         ' No attempt: nothing reached the host, not even a recording or the status.
         Assert.False(File.Exists(Path.Combine(TaskFolder(l_Folder, l_TaskID), "status.txt")))
         Assert.Empty(Directory.GetFiles(Path.Combine(l_Folder, "recordings")))

@@ -73,6 +73,8 @@ Public Class RecordingModuleTests
             Assert.Contains(l_Run.Lines(), Function(i_Line) i_Line.StartsWith("host: CloseTaskRecording " & l_RecordingID.ToString()))
             Assert.Contains("host: Terminate", l_Run.Lines())
         End Using
+        InProcessTests.GoTwice(Of InProcess.frmTaskRecordingPlayer)(l_Folder, l_RecordingID, New InProcess.TaskRecordingPlayerInterfaceObject(), TaskModuleCommand.PlayTaskRecording,
+                                                                    Sub(i_Form) FormDriver.Find(Of Button)(i_Form, "btnClose").PerformClick())
 
         Dim l_Duration As Double = Frames(l_Folder, l_RecordingID)(1)(0) / 1000.0
         Assert.Equal(New String() {"Task Recording Player [Recording of Task " & l_TaskID.ToString().Substring(0, 8) & "]",
@@ -90,7 +92,7 @@ Public Class RecordingModuleTests
         Dim l_Folder As String = TestFolder.Create(), l_TaskID As Guid = Guid.NewGuid()
         Dim l_RecordingID As Guid = RunOnce(l_Folder, l_TaskID, 0, "1", "3", "5")
         Dim l_Before()() As Integer = Frames(l_Folder, l_RecordingID)
-        Dim l_Totals As New List(Of String), l_Error As Exception = Nothing
+        Dim l_Totals As New List(Of String)
 
         FormDriver.WhenShown(Of InProcess.frmTaskRecordingEditor)(
             Sub(i_Form)
@@ -98,8 +100,12 @@ Public Class RecordingModuleTests
                 Dim l_Remove As RALVONORoundedButton = FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnRemoveFrame")
                 l_Totals.Add(FormDriver.Find(Of RoundedArea)(i_Form, "RoundedAreaBackdrop").Caption)
                 l_Totals.Add(l_Total.Text)
-                l_Number.Text = "3"
-                l_Error = Record.Exception(Sub() FormDriver.Raise(l_Remove, "OnClick", EventArgs.Empty))
+                ' A frame that is not there, and text that is not a number, are rejected.
+                For Each l_Text As String In {"3", "x"}
+                    l_Number.Text = l_Text
+                    AnswerMessage("Invalid frame index.", "btnOK")
+                    FormDriver.Raise(l_Remove, "OnClick", EventArgs.Empty)
+                Next
                 l_Number.Text = "1"
                 FormDriver.Raise(l_Remove, "OnClick", EventArgs.Empty)
                 FormDriver.Raise(FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnSave"), "OnClick", EventArgs.Empty)
@@ -114,8 +120,9 @@ Public Class RecordingModuleTests
         Using l_Run As New HostedModule(l_Folder, GetType(InProcess.TaskRecordingEditorInterfaceObject), TaskModuleCommand.EditTaskRecording, l_RecordingID)
             Assert.Contains("host: Terminate", l_Run.Lines())
         End Using
+        InProcessTests.GoTwice(Of InProcess.frmTaskRecordingEditor)(l_Folder, l_RecordingID, New InProcess.TaskRecordingEditorInterfaceObject(), TaskModuleCommand.EditTaskRecording,
+                                                                    Sub(i_Form) FormDriver.Find(Of RALVONORoundedButton)(i_Form, "btnClose").Go())
 
-        Assert.Equal("Invalid frame index.", l_Error.InnerException.Message)
         Assert.Equal(New String() {"Task Recording Editor [Recording of Task " & l_TaskID.ToString().Substring(0, 8) & "]", "3", "2"}, l_Totals.ToArray())
         ' Frame 1 is gone and the last frame moved up by the gap it leaves.
         Dim l_Closed As Integer = l_Before(2)(0) - (l_Before(1)(0) - l_Before(0)(0))
@@ -147,6 +154,7 @@ Public Class RecordingModuleTests
             Assert.Equal(Color.White.ToArgb(), l_Labels(1).ForeColor.ToArgb())
             Assert.Equal(Color.FromArgb(9, 16, 123).ToArgb(), l_Viewer.BackColor.ToArgb())
             Assert.Equal(l_Run.Host.Window.ClientSize.Width, l_Viewer.Width)
+            Assert.InRange(l_Labels(1).Bottom, l_Labels(0).Bottom, l_Viewer.ClientSize.Height)
 
             ' Placed inside the host's window: the viewer's colour shows there.
             Assert.True(FormDriver.WaitFor(Function() FormDriver.ScreenPixel(l_Run.Host.Window, New Point(400, 590)) = l_Viewer.BackColor.ToArgb()))

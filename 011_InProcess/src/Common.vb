@@ -31,6 +31,8 @@ Public Class Common
 
         Dim l_Index, l_StringLength As Integer
 
+        ' An empty string holds no number.
+        If Len(i_S) = 0 Then Return False
         l_StringLength = Len(i_S) - 1
         l_Index = 0
         ' Each character is checked on its own, so a sign, space or decimal point returns False
@@ -53,6 +55,7 @@ Public Class Common
         l_MessageBox.MessageText = i_MessageText
         l_MessageBox.Buttons = enmMessageBoxButtons.OK
         l_MessageBox.ShowDialog()
+        l_MessageBox.Dispose()
     End Sub
 
 End Class

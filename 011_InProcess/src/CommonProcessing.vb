@@ -20,6 +20,8 @@ Public Class CommonProcessing
     End Function
     Public Shared Function GetIntegerFromString(ByVal i_S As String, ByRef o_Value As Integer) As Boolean
         Dim iLoop As Integer
+        ' An empty string holds no number.
+        If Len(i_S) = 0 Then Return False
         ' Each character is tested on its own, so every single character must pass IsNumeric.
         For iLoop = 0 To Len(i_S) - 1
             If Not IsNumeric(i_S.Substring(iLoop, 1)) Then
@@ -43,5 +45,6 @@ Public Class CommonProcessing
         CustomMessageBox.MessageText = i_MessageText
         CustomMessageBox.Buttons = RALVONO.Common.TouchscreenControls.Types.enmMessageBoxButtons.OK
         CustomMessageBox.ShowDialog()
+        CustomMessageBox.Dispose()
     End Sub
 End Class

@@ -119,12 +119,15 @@ Public Class ResultViewer
 
         Me.BackColor = BackgroundColor
 
-        ' When nothing is loaded, the labels keep whatever text they last showed.
+        ' When nothing is loaded, the labels are emptied.
         If m_TaskResultLoaded Then
             ctlResultText.Text = "Task result text: "
             ctlAssociatedText.Text = "Associated text returned by Task Module Host interface: "
             ctlResultText.Text &= m_TaskResultText
             ctlAssociatedText.Text &= m_AssociatedText
+        Else
+            ctlResultText.Text = ""
+            ctlAssociatedText.Text = ""
         End If
 
         If m_HighlightResult Then
@@ -143,8 +146,8 @@ Public Class ResultViewer
     End Sub
 
     ''' <summary>
-    ''' With the border on, the margin is 6. For width 200 and height 100, the result label is 188
-    ''' by 88, and the associated label starts at top 6+88+6=100.
+    ''' With the border on, the margin is 6. For width 200 and height 100, each label is 188 by 41,
+    ''' and the associated label starts at top 6+41+6=53, 6 above the bottom margin.
     ''' </summary>
     Public Sub ResizeViewer(ByVal i_Left As Integer, ByVal i_Top As Integer, ByVal i_Width As Integer, ByVal i_Height As Integer)
         Dim l_Margin As Integer
@@ -164,12 +167,12 @@ Public Class ResultViewer
         ctlResultText.Left = l_Margin
         ctlResultText.Top = l_Margin
         ctlResultText.Width = Me.Width - (2 * l_Margin)
-        ctlResultText.Height = Me.Height - (2 * l_Margin)
+        ctlResultText.Height = (Me.Height - (2 * l_Margin) - 6) \ 2
 
         ctlAssociatedText.Left = l_Margin
         ctlAssociatedText.Top = ctlResultText.Top + ctlResultText.Height + 6
         ctlAssociatedText.Width = Me.Width - (2 * l_Margin)
-        ctlAssociatedText.Height = Me.Height - (2 * l_Margin)
+        ctlAssociatedText.Height = ctlResultText.Height
 
     End Sub
 

@@ -63,7 +63,9 @@ Public Class TaskEditorInterfaceObject
                 End If
 
             Finally
+                ' A later command creates a new dialog.
                 m_Dialog.Dispose()
+                m_Dialog = Nothing
             End Try
 
         Catch ex As Exception
@@ -96,7 +98,9 @@ Public Class TaskEditorInterfaceObject
             End If
 
         Finally
+            ' A later command creates a new dialog.
             m_Dialog.Dispose()
+            m_Dialog = Nothing
         End Try
 
     End Sub

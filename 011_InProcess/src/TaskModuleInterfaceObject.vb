@@ -363,7 +363,7 @@ Public MustInherit Class TaskModuleInterfaceObject
             If (Host Is Nothing) Then
                 m_Host.RequestTerminate()
             Else
-                Throw New Exception("Error calling host with RequestTerminate.")
+                Throw New Exception("Error calling host with RequestTerminate.", e)
             End If
         End Try
     End Sub

@@ -260,8 +260,7 @@ Public Class TaskRecording
 
                 StreamLoad_Integer(TaskRecordingStream, m_NumFrames)
 
-                ' The duration is the time of the last frame. With no frames it is left at its
-                ' previous value.
+                ' The duration is the time of the last frame. With no frames it is zero.
                 If (m_NumFrames > 0) Then
                     Dim NewPosition As Int64 = Me.m_StreamPosition_BeginTaskRecording + 4 + (Me.NumFrames - 1) * Me.LengthOfFrameInStream
                     SetStreamPosition(TaskRecordingStream, NewPosition)
@@ -271,6 +270,8 @@ Public Class TaskRecording
                     IsLastFrame = False
                     GetNextFrameFromCurrentStreamPosition(Frame, IsLastFrame)
                     m_TaskRecordingDurationInMilliseconds = Frame.FrameTimeInMilliseconds
+                Else
+                    m_TaskRecordingDurationInMilliseconds = 0
                 End If
             Else
                 Throw New Exception("Unrecognized data format.")

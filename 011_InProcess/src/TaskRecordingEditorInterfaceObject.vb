@@ -90,6 +90,11 @@ Public Class TaskRecordingEditorInterfaceObject
 			ErrorString = Ex.Message
 			Throw Ex
 
+		Finally
+
+			' The Using block disposed the dialog; a later command creates a new one.
+			m_Dialog = Nothing
+
 		End Try
 
 	End Sub

@@ -80,6 +80,11 @@ Public Class TaskRecordingPlayerInterfaceObject
 
             Throw Ex
 
+        Finally
+
+            ' The Using block disposed the player; a later command creates a new one.
+            m_Dialog = Nothing
+
         End Try
 
     End Sub

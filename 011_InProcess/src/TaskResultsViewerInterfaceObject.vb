@@ -3,7 +3,7 @@ Imports System.Runtime.InteropServices
 Imports System.IO
 
 
-<ComVisible(True), Guid("7A6500C1-EC53-41EE-BB37-BE6958873942")> _
+<ComVisible(True), Guid("F9D9FBFF-6B65-49CB-948C-798AE2B9B907")> _
 Public Class TaskResultsViewerInterfaceObject
     Inherits TaskModuleInterfaceObject
 

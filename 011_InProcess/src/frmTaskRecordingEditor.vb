@@ -80,8 +80,8 @@ Public Class frmTaskRecordingEditor
 
         Else
 
-            ' Should never happen -- just in case
-            Throw New Exception("Invalid frame index.")
+            ' Text that is not a number, or a frame that is not there, is rejected.
+            DisplayCustomMessageBox("Information", "Invalid frame index.")
 
         End If
 

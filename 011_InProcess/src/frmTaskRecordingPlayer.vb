@@ -193,11 +193,14 @@ Public Class frmTaskRecordingPlayer
             Finally
                 l_MediaItemStream = Nothing
                 InterfaceObject.CloseMediaItem(l_MediaItemID)
-                DisplayCustomMessageBox("Information", "Image saved.")
             End Try
+            ' Reached only when the image was saved.
+            DisplayCustomMessageBox("Information", "Image saved.")
 
         Finally
-            l_Image = Nothing
+            If l_Image IsNot Nothing Then
+                l_Image.Dispose()
+            End If
         End Try
     End Sub
 
@@ -215,6 +218,9 @@ Public Class frmTaskRecordingPlayer
         m_Form = i_Form
         m_StopRequested = False
         m_CloseRequested = False
+        ' Playing from this click on, so a second click before the engine thread starts does not
+        ' start a second engine.
+        m_Engine_PlayState = enmPlayState.Playback
 
         Dim l_Delegate As New Engine_Go_Delegate(AddressOf Engine_Go)
         l_Delegate.BeginInvoke(m_DisplayFrame, Nothing, l_Delegate)

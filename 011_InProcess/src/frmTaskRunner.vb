@@ -59,8 +59,12 @@ Public Class frmTaskRunner
 
     Private Sub btnGuess_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGuess.Click
 
-        ' The text must convert with CInt. Empty or non-numeric text raises an exception before
-        ' the attempt is recorded or counted.
+        ' Empty or non-numeric text is rejected before the attempt is recorded or counted.
+        If Not GetIntegerFromString(Me.ctlEnteredValue.Text, m_RunState.EnteredDigit) Then
+            DisplayCustomMessageBox("Information", "Please enter a number.")
+            ctlEnteredValue.Focus()
+            Exit Sub
+        End If
         GetPage()
         AddFrameToRecording()
         ' Counted after the frame is recorded, so the total includes the correct guess. Right on
