@@ -39,6 +39,13 @@ Public Class TouchscreenControlsTests
             Assert.Equal(New String() {"btnRetry", "btnAbort", "btnIgnore"}, l_Visible)
             Assert.NotNull(l_Icon)
         End Using
+
+        ' Y answers Yes, beside Yes to all and No to all.
+        Using l_Box As New frmCustomMsgBox()
+            l_Box.Buttons = enmMessageBoxButtons.Yes_YesToAll_No_NoToAll_Cancel
+            FormDriver.WhenShown(Of frmCustomMsgBox)(Sub(i_Box) FormDriver.Raise(i_Box, "OnKeyDown", KeyDown(Keys.Y)))
+            Assert.Equal(enmMessageBoxResult.Yes, l_Box.ShowDialog())
+        End Using
     End Sub
 
     <Fact>
@@ -155,6 +162,14 @@ Public Class TouchscreenControlsTests
             l_Tick.Invoke(l_Area, {Nothing, EventArgs.Empty})
             Assert.Equal("Value missing", l_Message.Text)
 
+            ' An error set while a fade runs fades in red.
+            l_Area.SetFadeMessage("Saved")
+            l_Area.SetErrorMessage("Value missing")
+            For l_Step As Integer = 1 To 12
+                l_Tick.Invoke(l_Area, {Nothing, EventArgs.Empty})
+            Next
+            Assert.Equal(Color.FromArgb(191, 255, 0, 0), l_Message.ForeColor)
+
             l_Area.ClearMessages()
             Assert.False(FormDriver.Find(Of Panel)(l_Area, "pnlMessage").Visible)
         End Using
@@ -189,7 +204,8 @@ Public Class TouchscreenControlsTests
         Assert.Equal(New String() {"checked", "unchecked"}, l_Events.ToArray())
 
         Dim l_Group As New Panel()
-        Dim l_First As New RALVONOStickyButton With {.Name = "first"}, l_Second As New RALVONOStickyButton With {.Name = "second"}
+        ' Buttons made in code, with no names.
+        Dim l_First As New RALVONOStickyButton(), l_Second As New RALVONOStickyButton()
         l_Group.Controls.AddRange({l_First, l_Second})
         FormDriver.Raise(l_First, "OnMouseDown", l_Press)
         FormDriver.Raise(l_First, "OnMouseDown", l_Press)
@@ -263,7 +279,8 @@ Public Class TouchscreenControlsTests
             l_List.UseRALVONOCustomSorting = True
             l_List.Columns.Add(New RALVONOColumnHeader("Name", 100, HorizontalAlignment.Left, RALVONOColumnHeader.enmRALVONOListViewColumnValueType.cvtString, RALVONOColumnHeader.enmRALVONOListViewColumnWidthBehaviour.cwbProportional))
             l_List.Columns.Add(New RALVONOColumnHeader("Size", 100, HorizontalAlignment.Right, RALVONOColumnHeader.enmRALVONOListViewColumnValueType.cvtNumber, RALVONOColumnHeader.enmRALVONOListViewColumnWidthBehaviour.cwbFixed))
-            For Each l_Row As String() In {New String() {"b", "10"}, New String() {"a", "100"}, New String() {"c", "9"}}
+            ' "d" has no size: the missing cell sorts as empty.
+            For Each l_Row As String() In {New String() {"b", "10"}, New String() {"a", "100"}, New String() {"c", "9"}, New String() {"d"}}
                 l_List.Items.Add(New ListViewItem(l_Row))
             Next
             l_Form.Controls.Add(l_List)
@@ -274,11 +291,45 @@ Public Class TouchscreenControlsTests
 
             Dim l_Order As Func(Of String) = Function() String.Join(",", l_List.Items.Cast(Of ListViewItem)().Select(Function(i_Item) i_Item.Text))
             FormDriver.Raise(l_List, "OnColumnClick", New ColumnClickEventArgs(1))
-            Assert.Equal("c,b,a", l_Order())
+            Assert.Equal("d,c,b,a", l_Order())
             FormDriver.Raise(l_List, "OnColumnClick", New ColumnClickEventArgs(1))
-            Assert.Equal("a,b,c", l_Order())
+            Assert.Equal("a,b,c,d", l_Order())
             FormDriver.Raise(l_List, "OnColumnClick", New ColumnClickEventArgs(0))
-            Assert.Equal("a,b,c", l_Order())
+            Assert.Equal("a,b,c,d", l_Order())
+        End Using
+
+        ' Proportional columns that are all zero wide share the width.
+        Using l_Form As New Form(), l_List As New RALVONOListView()
+            l_List.View = View.Details
+            For Each l_Name As String In {"A", "B"}
+                l_List.Columns.Add(New RALVONOColumnHeader(l_Name, 0, HorizontalAlignment.Left, RALVONOColumnHeader.enmRALVONOListViewColumnValueType.cvtString, RALVONOColumnHeader.enmRALVONOListViewColumnWidthBehaviour.cwbProportional))
+            Next
+            l_Form.Controls.Add(l_List)
+            l_Form.Show()
+            Assert.True(FormDriver.WaitFor(Function() l_List.Columns(0).Width > 0 AndAlso Math.Abs(l_List.Columns(0).Width - l_List.Columns(1).Width) <= 1))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TreeView_KeepsTheMultiSelectionGivenBack()
+        Using l_Tree As New RALVONOTreeView()
+            l_Tree.Nodes.AddRange({New TreeNode("a"), New TreeNode("b")})
+            l_Tree.SelectedNodes = New List(Of TreeNode) From {l_Tree.Nodes(0)}
+            Dim l_Selection As List(Of TreeNode) = l_Tree.SelectedNodes
+            l_Selection.Add(l_Tree.Nodes(1))
+            l_Tree.SelectedNodes = l_Selection
+            Assert.Equal(2, l_Tree.SelectedNodes.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ProgressBar_AnEmptyRangeShowsNoBar()
+        Using l_Bar As New RALVONOProgressBar(), l_Bitmap As New Bitmap(150, 24)
+            l_Bar.Size = l_Bitmap.Size
+            l_Bar.Maximum = 0
+            l_Bar.Value = 5
+            l_Bar.DrawToBitmap(l_Bitmap, New Rectangle(Point.Empty, l_Bitmap.Size))
+            Assert.Equal(0, l_Bar.Value)
         End Using
     End Sub
 
@@ -351,6 +402,21 @@ Public Class TouchscreenControlsTests
         Dim l_Right As New RALVONOAutoLayoutRightCheckBoxPanel(300, RALVONOAutoLayoutRightCheckBoxPanel.Align.Right, 100, "Show results", False)
         Assert.Equal(l_Right.Label.Right + 3, l_Right.CheckBox.Left)
         Assert.Equal(300, l_Right.CheckBox.Right)
+    End Sub
+
+    <Fact>
+    Public Sub RadioButtonPanels_AClickOnARowUnchecksItsSiblings()
+        Dim l_Parent As New Panel()
+        Dim l_First As New RALVONOAutoLayoutRadioButtonPanel(300, "First"), l_Second As New RALVONOAutoLayoutRadioButtonPanel(300, "Second")
+        l_Parent.Controls.AddRange({l_First, l_Second})
+        Dim l_Changed As Integer = 0
+        AddHandler l_Second.Changed, Sub(i_Sender, i_Args) l_Changed += 1
+
+        FormDriver.Raise(l_First, "OnClick", EventArgs.Empty)
+        FormDriver.Raise(l_Second.Label, "OnClick", EventArgs.Empty)
+        Assert.True(l_Second.RadioButton.Checked)
+        Assert.False(l_First.RadioButton.Checked)
+        Assert.Equal(1, l_Changed)
     End Sub
 
     <Fact>

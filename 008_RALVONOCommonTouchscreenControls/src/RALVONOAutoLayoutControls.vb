@@ -1017,6 +1017,7 @@ Public Class RALVONOAutoLayoutControls
         ' Reading Handle creates the window handle if it does not exist yet.
         Graphics = Graphics.FromHwnd(Me.Handle)
         Size = Graphics.MeasureString(Me.Text, Me.Font)
+        Graphics.Dispose()
         ' Adding 0.5 before CInt rounds the measured width up in most cases; a measured 73.2
         ' becomes 74.
         Me.Width = CInt(Size.Width + 0.5F)

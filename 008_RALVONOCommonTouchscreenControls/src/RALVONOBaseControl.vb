@@ -59,7 +59,7 @@ Public Class RALVONOBaseControl
 	End Property
 #End If
 
-	<System.ComponentModel.DefaultValueAttribute(594)> _
+	<System.ComponentModel.DefaultValueAttribute(560)> _
 	Overridable Property MinHeight() As Integer
 		Get
 			Dim iLoop As Integer

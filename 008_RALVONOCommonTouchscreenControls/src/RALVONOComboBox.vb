@@ -329,6 +329,10 @@ Public Class RALVONOComboBox
     Private Sub RequireBrushes()
         If m_BrushesValid Then Exit Sub
 
+        ' The brushes of the previous colours are released first.
+        If m_ForeColorBrush IsNot Nothing Then m_ForeColorBrush.Dispose()
+        If m_BackColorBrush IsNot Nothing Then m_BackColorBrush.Dispose()
+        If m_DisabledTextBrush IsNot Nothing Then m_DisabledTextBrush.Dispose()
         m_ForeColorBrush = New SolidBrush(ForeColor)
         m_BackColorBrush = New SolidBrush(BackColor)
         m_DisabledBackColorBrush = SystemBrushes.ControlLight
@@ -398,6 +402,7 @@ Public Class RALVONOComboBox
             e.Graphics.DrawString(l_DrawText, e.Font, l_ForeColor, l_Bounds, l_StringFormat)
             e.DrawFocusRectangle()
         End If
+        l_StringFormat.Dispose()
     End Sub
 
     Private Sub MeasureItemHandler(ByVal Sender As Object, ByVal e As System.Windows.Forms.MeasureItemEventArgs) Handles Me.MeasureItem

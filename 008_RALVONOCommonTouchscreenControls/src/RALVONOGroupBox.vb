@@ -134,6 +134,7 @@ Public Class RALVONOGroupBox
     ''' </summary>
     Protected Overrides Sub OnTextChanged(ByVal e As System.EventArgs)
         Me.Invalidate()
+        MyBase.OnTextChanged(e)
     End Sub
 
 

@@ -7,6 +7,8 @@ Partial Class RALVONOListBox
             If Not (components Is Nothing) Then
                 components.Dispose()
             End If
+            If m_ForeColorBrush IsNot Nothing Then m_ForeColorBrush.Dispose()
+            If m_DisabledTextBrush IsNot Nothing Then m_DisabledTextBrush.Dispose()
         End If
         MyBase.Dispose(disposing)
     End Sub

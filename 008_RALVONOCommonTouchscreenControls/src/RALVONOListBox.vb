@@ -117,12 +117,15 @@ Public Class RALVONOListBox
     Dim m_DisabledTextBrush As Brush
 
     ''' <summary>
-    ''' Built once, on first draw. The highlight brush is a shared system brush and must not be
+    ''' Built on first draw, and again after a ForeColor change. The highlight brush is a shared system brush and must not be
     ''' disposed, unlike the other two.
     ''' </summary>
     Private Sub RequireBrushes()
         If m_BrushesValid Then Return
 
+        ' The brushes of the previous colours are released first.
+        If m_ForeColorBrush IsNot Nothing Then m_ForeColorBrush.Dispose()
+        If m_DisabledTextBrush IsNot Nothing Then m_DisabledTextBrush.Dispose()
         m_ForeColorBrush = New SolidBrush(Me.ForeColor)
         m_HighlightTextBrush = SystemBrushes.HighlightText
         m_DisabledTextBrush = New SolidBrush(SystemColors.GrayText)
@@ -163,7 +166,7 @@ Public Class RALVONOListBox
         ' Index is -1 when an empty list is drawn; the guard then skips both the text and the
         ' focus rectangle.
         If e.Index > -1 And e.Index < Items.Count Then
-            WorkingText = (e.Index) & " " & Items.Count
+            WorkingText = GetItemText(Items(e.Index))
             ' This is an exact type test, so a subclass of DataRowView falls through to ToString.
             If Items(e.Index).GetType Is GetType(String) Then
                 WorkingText = CType(Items(e.Index), String)
@@ -183,6 +186,15 @@ Public Class RALVONOListBox
 
             e.DrawFocusRectangle()
         End If
+        sf.Dispose()
+    End Sub
+
+    Protected Overrides Sub OnForeColorChanged(ByVal e As System.EventArgs)
+
+        ' Forces RequireBrushes to rebuild the text brush on the next draw.
+        m_BrushesValid = False
+        MyBase.OnForeColorChanged(e)
+
     End Sub
 
 #End Region

@@ -440,6 +440,9 @@ Public Class RALVONOListView
             End If
         Next
 
+        ' Variable columns that are all zero wide share the space equally.
+        If iSumVariableColWidths = 0 Then iSumVariableColWidths = cMINWIDTH * iNumVariableCols
+
         ' if we have less space available than the minimum that we want to allocate ourselves, give it 
         ' fix 2010-003-004, 2010-003-005
         If iAreaAvailable <= cMINWIDTH * iNumVariableCols Then
@@ -579,6 +582,11 @@ Public Class RALVONOListView
     Private Sub RequireBrushes()
         If m_BrushesValid Then Exit Sub
 
+        ' The brushes of the previous colours are released first.
+        If m_ForeColorBrush IsNot Nothing Then m_ForeColorBrush.Dispose()
+        If m_BackColorBrush IsNot Nothing Then m_BackColorBrush.Dispose()
+        If m_DisabledTextBrush IsNot Nothing Then m_DisabledTextBrush.Dispose()
+        If m_AlternateBackgroundBrush IsNot Nothing Then m_AlternateBackgroundBrush.Dispose()
         m_ForeColorBrush = New SolidBrush(ForeColor)
         m_BackColorBrush = New SolidBrush(BackColor)
         ' System brushes are shared and are never disposed here.
@@ -673,6 +681,7 @@ Public Class RALVONOListView
                     x += iWidth
                 End If
             Next
+            aFormat.Dispose()
 
         Finally
             ' Only the Graphics wrapper is disposed; the device context belongs to the native
@@ -878,6 +887,12 @@ Public Class RALVONOListViewColumnSorter
 
         Dim iColType As Types.enmColType
 
+        ' An item with fewer subitems than the sort column has empty text there, as it is drawn.
+        Dim textX As String = ""
+        Dim textY As String = ""
+        If SortColumnIndex < listviewX.SubItems.Count Then textX = listviewX.SubItems(SortColumnIndex).Text
+        If SortColumnIndex < listviewY.SubItems.Count Then textY = listviewY.SubItems(SortColumnIndex).Text
+
         ' Compare the two items according to the col and colType info
 
         selHdr = CType(listviewX.ListView.Columns(SortColumnIndex), RALVONOColumnHeader)
@@ -890,14 +905,14 @@ Public Class RALVONOListViewColumnSorter
             Dim dtB As Date
             Try
                 ' Empty dates become Date.MinValue and sort first ascending.
-                dtA = TextToDate(listviewX.SubItems(SortColumnIndex).Text)
-                dtB = TextToDate(listviewY.SubItems(SortColumnIndex).Text)
+                dtA = TextToDate(textX)
+                dtB = TextToDate(textY)
 
                 lReturnVal = Date.Compare(dtA, dtB)
             Catch
                 ' Unparsable text falls back to a string compare for this pair only.
-                lReturnVal = String.Compare(listviewX.SubItems(SortColumnIndex).Text, _
-                    listviewY.SubItems(SortColumnIndex).Text)
+                lReturnVal = String.Compare(textX, _
+                    textY)
 
 
             End Try
@@ -905,26 +920,26 @@ Public Class RALVONOListViewColumnSorter
         ElseIf iColType = Types.enmColType.ctNumeric Then
 
             ' Val reads only a leading number: "12 kg" gives 12 and "abc" gives 0.
-            Dim iX As Double = Val(listviewX.SubItems(SortColumnIndex).Text)
-            Dim iY As Double = Val(listviewY.SubItems(SortColumnIndex).Text)
+            Dim iX As Double = Val(textX)
+            Dim iY As Double = Val(textY)
 
             ' fix 2011-022-019 - sort by number rather than as string
             lReturnVal = iX.CompareTo(iY)
 
         ElseIf iColType = Types.enmColType.ctString Then
 
-            lReturnVal = String.Compare(listviewX.SubItems(SortColumnIndex).Text, _
-                listviewY.SubItems(SortColumnIndex).Text)
+            lReturnVal = String.Compare(textX, _
+                textY)
         ElseIf iColType = Types.enmColType.ctFormattedFileSize Then
-            Dim SizeX As Long = Core.Common.DisplayStringToFileSize(listviewX.SubItems(SortColumnIndex).Text)
-            Dim SizeY As Long = Core.Common.DisplayStringToFileSize(listviewY.SubItems(SortColumnIndex).Text)
+            Dim SizeX As Long = Core.Common.DisplayStringToFileSize(textX)
+            Dim SizeY As Long = Core.Common.DisplayStringToFileSize(textY)
 
             lReturnVal = SizeX.CompareTo(SizeY)
 
         ElseIf iColType = Types.enmColType.ctOther Then
 
-            lReturnVal = String.Compare(listviewX.SubItems(SortColumnIndex).Text, _
-                listviewY.SubItems(SortColumnIndex).Text)
+            lReturnVal = String.Compare(textX, _
+                textY)
 
         Else
             Throw New System.ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.P918, "Column sorter", ""))

@@ -92,7 +92,8 @@ Public Class RALVONONavButton
         End Get
         Set(ByVal Value As Image)
             m_Image_Normal = Value
-            pbButton.Image = m_Image_Normal
+            ' Shows the image of the current state, the selected one while selected.
+            Selected = m_Selected
         End Set
     End Property
 
@@ -102,7 +103,8 @@ Public Class RALVONONavButton
         End Get
         Set(ByVal Value As Image)
             m_Image_Rollover = Value
-            pbButton.Image = m_Image_Normal
+            ' Shows the image of the current state, the selected one while selected.
+            Selected = m_Selected
         End Set
     End Property
 
@@ -112,7 +114,8 @@ Public Class RALVONONavButton
         End Get
         Set(ByVal Value As Image)
             m_Image_Selected = Value
-            pbButton.Image = m_Image_Normal
+            ' Shows the image of the current state, the selected one while selected.
+            Selected = m_Selected
         End Set
     End Property
 

@@ -63,6 +63,7 @@ Public Class RALVONOProgressBar
         ' rebuild the background 
         Me.RefreshRectangles()
         Me.Invalidate()
+        MyBase.OnResize(e)
     End Sub
 
     ''' <summary>
@@ -71,6 +72,7 @@ Public Class RALVONOProgressBar
     Private Sub RefreshRectangles()
         ' used to refresh the background behind the progress bar, only called when necesssary
         m_OutlineRectangle = GetInnerRectangle(Me.ClientRectangle, m_borderThickness)
+        If m_Outline IsNot Nothing Then m_Outline.Dispose()
         m_Outline = ControlGraphics.CreateRoundRectGraphicsPath(m_OutlineRectangle, m_radius)
         m_baseBarRectangle = GetBaseBarRectangle(m_OutlineRectangle, m_radius)
     End Sub
@@ -122,8 +124,8 @@ Public Class RALVONOProgressBar
         Dim paintBrush As SolidBrush = New SolidBrush(m_barColor)
         Dim borderPen As Pen = New Pen(m_borderColour, m_borderThickness)
         ' VB / divides as floating point. Example: val 25, min 0, max 100 gives 0.25. With val
-        ' clamped, the result runs from 0 to 1.
-        Dim scaleAmount As Single = CSng((val - min) / (max - min))
+        ' clamped, the result runs from 0 to 1; an empty range (max = min) gives 0.
+        Dim scaleAmount As Single = If(max = min, 0, CSng((val - min) / (max - min)))
         Dim barRadius As Integer = CInt(m_radius / 2)
 
         ' 'Background_Path'
@@ -150,6 +152,9 @@ Public Class RALVONOProgressBar
         ' Border drawn after the bar so it covers the bar's edge.
         g.DrawPath(borderPen, background)
         paintBrush.Dispose()
+        borderPen.Dispose()
+        background.Dispose()
+        bar.Dispose()
 
     End Sub
 
@@ -232,7 +237,7 @@ Public Class RALVONOProgressBar
                 val = Value
             End If
 
-            Dim scaleAmount As Single = CSng((val - min) / (max - min))
+            Dim scaleAmount As Single = If(max = min, 0, CSng((val - min) / (max - min)))
             Dim currentBar As Rectangle
 
             ' Zero width matches what OnPaint records for an empty bar.

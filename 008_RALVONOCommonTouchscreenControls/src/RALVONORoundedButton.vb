@@ -223,6 +223,9 @@ Public Class RALVONORoundedButton
 		g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
 		g.FillPath(fillBrush, path)
 		g.DrawPath(borderPen, path)
+		path.Dispose()
+		fillBrush.Dispose()
+		borderPen.Dispose()
 		If Text.Length > 0 Then
 			textFont = Me.Font
 			textSize = g.MeasureString(Text, textFont, New SizeF(ClientSize.Width, ClientSize.Height))
@@ -266,11 +269,15 @@ Public Class RALVONORoundedButton
 						Dim p As New Pen(Color.Black)
 						p.DashStyle = Drawing.Drawing2D.DashStyle.Dot
 						g.DrawRectangle(p, Me.Left, Me.Top, Me.Width, Me.Height)
+						p.Dispose()
 					End If
 			End Select
 
-			g.DrawString(Me.Text, textFont, New SolidBrush(Me.ForeColor), rectF, sf)
+			Dim textBrush As New SolidBrush(Me.ForeColor)
+			g.DrawString(Me.Text, textFont, textBrush, rectF, sf)
+			textBrush.Dispose()
 		End If
+		sf.Dispose()
 
 	End Sub
 
@@ -281,16 +288,19 @@ Public Class RALVONORoundedButton
 			m_MouseDown = True 'DR923
 			Invalidate()
 		End If
+		MyBase.OnMouseDown(e)
 	End Sub
 
 	Protected Overrides Sub OnMouseEnter(ByVal e As System.EventArgs)
 		m_MouseOver = True 'DR923
 		Invalidate()
+		MyBase.OnMouseEnter(e)
 	End Sub
 
 	Protected Overrides Sub OnMouseLeave(ByVal e As System.EventArgs)
 		m_MouseOver = False 'DR923
 		Invalidate()
+		MyBase.OnMouseLeave(e)
 	End Sub
 
 	Protected Overrides Sub OnMouseMove(ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -308,6 +318,7 @@ Public Class RALVONORoundedButton
 				Invalidate()
 			End If
 		End If
+		MyBase.OnMouseMove(e)
 	End Sub
 
 	Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -315,6 +326,7 @@ Public Class RALVONORoundedButton
 			m_MouseDown = False 'DR923
 			Invalidate()
 		End If
+		MyBase.OnMouseUp(e)
 	End Sub
 
 	Protected Overrides Sub OnClick(ByVal e As System.EventArgs)
@@ -324,10 +336,12 @@ Public Class RALVONORoundedButton
 
 	Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
 		Invalidate()
+		MyBase.OnGotFocus(e)
 	End Sub
 
 	Protected Overrides Sub OnLostFocus(ByVal e As EventArgs)
 		Invalidate()
+		MyBase.OnLostFocus(e)
 	End Sub
 	Protected Overrides Sub OnDoubleClick(ByVal e As EventArgs)
 		'Do nothing

@@ -154,9 +154,8 @@ Public Class RALVONOStickyButton
 		For Each obj In Parent.Controls
 			If obj.GetType() Is GetType(RALVONOStickyButton) Then
 				btn = DirectCast(obj, RALVONOStickyButton)
-				' Parses as (btn.Name = Name) = False, so a sibling is skipped only when its
-				' Name equals this one.
-				If btn.Name = Name = False Then
+				' Only this button itself is skipped, whatever the siblings' names.
+				If btn IsNot Me Then
 					If btn.ButtonStyle = enmButtonStyle.Radio Then
 						If Checked Then
 							btn.Checked = False
@@ -212,6 +211,9 @@ Public Class RALVONOStickyButton
 		g.SmoothingMode = SmoothingMode.AntiAlias
 		g.FillPath(b, pth)
 		g.DrawPath(p, pth)
+		pth.Dispose()
+		b.Dispose()
+		p.Dispose()
 
            ' The text and the image are drawn only when Text is non-empty.
            If [Text].Length > 0 Then
@@ -267,8 +269,8 @@ Public Class RALVONOStickyButton
                    bImgHeight = Image.Height
                    bImgWidth = Image.Width
                    bImgLeft = 10 + offset
-                   bImgTop = CInt((ClientRectangle.Height - bImgWidth) / 2 + offset)
-                   g.DrawImage(Image, bImgLeft, bImgTop, bImgHeight, bImgWidth)
+                   bImgTop = CInt((ClientRectangle.Height - bImgHeight) / 2 + offset)
+                   g.DrawImage(Image, bImgLeft, bImgTop, bImgWidth, bImgHeight)
                End If
                ' ForeColor is reset after drawing, so a ForeColor set by a caller is replaced by
                ' White or GrayText at the next paint.

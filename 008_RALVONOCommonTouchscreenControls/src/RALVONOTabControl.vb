@@ -228,6 +228,9 @@ Public Class RALVONOTabControl
                bottomLines.CloseFigure()
 
                g.DrawPath(whitePen, bottomLines)
+               bottomLines.Dispose()
+               bluePen.Dispose()
+               whitePen.Dispose()
 
            Catch ex As Exception
                MsgBox(ex.ToString)
@@ -265,6 +268,7 @@ Public Class RALVONOTabControl
            Try
                Dim b As New SolidBrush(m_cBackColor)
                pe.Graphics.FillRectangle(b, 0, 0, Me.Width, Me.Height)
+               b.Dispose()
            Catch ex As Exception
                MsgBox(ex.ToString)
            End Try

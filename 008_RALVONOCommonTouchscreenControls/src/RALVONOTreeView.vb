@@ -138,9 +138,10 @@ Public Class RALVONOTreeView
             ' Nothing.
             If value Is Nothing Then value = New List(Of TreeNode)
             RemovePaintFromNodes()
-            ' The old list instance is emptied before it is replaced, so a list taken earlier
-            ' from the getter is left empty. The new list is kept as given, not copied.
-            m_SelectedNodes.Clear()
+            ' Another list instance is emptied before it is replaced, so a list taken earlier
+            ' from the getter is left empty; the same instance given back keeps its nodes. The
+            ' new list is kept as given, not copied.
+            If value IsNot m_SelectedNodes Then m_SelectedNodes.Clear()
             m_SelectedNodes = value
             PaintSelectedNodes()
         End Set
@@ -426,6 +427,8 @@ Public Class RALVONOTreeView
         ' the end of OnAfterSelect.
         m_InSelect = True
         MyBase.OnBeforeSelect(e)
+        ' A cancelled selection never reaches OnAfterSelect, so the mark is cleared here.
+        If e.Cancel Then m_InSelect = False
     End Sub
 
     Protected Overrides Sub OnAfterSelect(ByVal e As System.Windows.Forms.TreeViewEventArgs)
@@ -552,7 +555,7 @@ Public Class RALVONOTreeView
         PaintSelectedNodes()
     End Sub
 
-    Private Sub RALVONOTreeView_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Leave
+    Private Sub RALVONOTreeView_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LostFocus
         PaintSelectedNodes()
     End Sub
 End Class

@@ -214,6 +214,7 @@ Partial Public Class RoundedArea
         If i_Message = "" Then
             Me.pnlMessage.Visible = False
         Else
+            m_blnShowingError = True
             Me.lblMessage.ForeColor = clrErrorMessage
             Me.SetMessageControls(i_Message)
         End If
@@ -234,6 +235,7 @@ Partial Public Class RoundedArea
             m_FadeStep = 0
         Else
 
+            m_blnShowingError = False
             Me.lblMessage.ForeColor = Color.FromArgb(255, 180, 19)
 
             ' Sets Message and Starts Processing

@@ -242,7 +242,7 @@ Private Sub InitializeComponent()
     Me.btnYesToAll.DefaultKey = False
     Me.btnYesToAll.Font = New System.Drawing.Font("Lucida Sans Unicode", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
     Me.btnYesToAll.ForeColor = System.Drawing.Color.White
-    Me.btnYesToAll.Key = System.Windows.Forms.Keys.Y
+    Me.btnYesToAll.Key = System.Windows.Forms.Keys.None
     Me.btnYesToAll.Location = New System.Drawing.Point(160, 216)
     Me.btnYesToAll.Name = "btnYesToAll"
     Me.btnYesToAll.Size = New System.Drawing.Size(75, 24)
@@ -257,7 +257,7 @@ Private Sub InitializeComponent()
     Me.btnNoToall.DefaultKey = False
     Me.btnNoToall.Font = New System.Drawing.Font("Lucida Sans Unicode", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
     Me.btnNoToall.ForeColor = System.Drawing.Color.White
-    Me.btnNoToall.Key = System.Windows.Forms.Keys.Y
+    Me.btnNoToall.Key = System.Windows.Forms.Keys.None
     Me.btnNoToall.Location = New System.Drawing.Point(240, 216)
     Me.btnNoToall.Name = "btnNoToall"
     Me.btnNoToall.Size = New System.Drawing.Size(75, 24)
