@@ -164,6 +164,8 @@ Public Class RALVONOLabel
 		e.Graphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.ClearTypeGridFit
 		e.Graphics.DrawString(Me.Text, Me.Font, TextBrush, rect, _
 		 sf)
+		TextBrush.Dispose()
+		sf.Dispose()
 	End Sub
 
 End Class
