@@ -117,8 +117,8 @@ Public Class RALVONOListBox
     Dim m_DisabledTextBrush As Brush
 
     ''' <summary>
-    ''' Built on first draw, and again after a ForeColor change. The highlight brush is a shared system brush and must not be
-    ''' disposed, unlike the other two.
+    ''' Built on first draw, and again after a ForeColor change. The highlight brush is a shared
+    ''' system brush and must not be disposed, unlike the other two.
     ''' </summary>
     Private Sub RequireBrushes()
         If m_BrushesValid Then Return
