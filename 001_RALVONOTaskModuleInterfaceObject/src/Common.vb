@@ -76,14 +76,14 @@ Public Class TaskVariants
 				Dim Count As Integer
 				StreamLoad_Integer(i_Stream, Count)
 				' A count of zero or less reads no entries.
-				For I0 As Integer = 0 To Count - 1
+				For Index As Integer = 0 To Count - 1
 					Dim TaskVariant As New TaskVariant
 					' The variant is added before its strings are read, so if a read throws,
 					' the list keeps it.
 					Add(TaskVariant)
 					StreamLoad_UnicodeString(i_Stream, TaskVariant.Name)
 					StreamLoad_UnicodeString(i_Stream, TaskVariant.Description)
-				Next I0
+				Next Index
 			Case Else
 				Global.RALVONO.Common.Core.Common.ThrowUnrecognizedDataFormat()
 		End Select
@@ -96,11 +96,11 @@ Public Class TaskVariants
 
 		StreamSave_GUID(i_Stream, New Guid(DataFormat_TaskVariants))
 		StreamSave_Integer(i_Stream, Count)
-		For I0 As Integer = 0 To Count - 1
-			Dim TaskVariant As TaskVariant = Item(I0)
+		For Index As Integer = 0 To Count - 1
+			Dim TaskVariant As TaskVariant = Item(Index)
 			StreamSave_UnicodeString(i_Stream, TaskVariant.Name)
 			StreamSave_UnicodeString(i_Stream, TaskVariant.Description)
-		Next I0
+		Next Index
 
 	End Sub
 
@@ -222,7 +222,7 @@ Public Class TaskResultItem
                        Global.RALVONO.Common.Core.Common.ThrowUnrecognizedDataFormat()
                End Select
 
-		Catch E0 As Exception
+		Catch
 			' Clearing on any failure leaves no half-loaded item behind. Throw then rethrows
 			' the original exception.
 			Clear()
@@ -276,14 +276,14 @@ Public Class TaskResultItem
                Case New Guid(DataFormat_TaskResultItems)
                    Dim Count As Integer
                    StreamLoad_Integer(i_Stream, Count)
-                   For I0 As Integer = 0 To Count - 1
+                   For Index As Integer = 0 To Count - 1
                        Dim TaskResultItem As New TaskResultItem
                        ' The item is added before it loads, so if the load throws, the list keeps
                        ' a cleared item.
                        Add(TaskResultItem)
                        ' Each item reads its own format GUID before its fields.
                        TaskResultItem.LoadFromStream(i_Stream)
-                   Next I0
+                   Next Index
                Case Else
                    Global.RALVONO.Common.Core.Common.ThrowUnrecognizedDataFormat()
            End Select
@@ -295,10 +295,9 @@ Public Class TaskResultItem
        Public Sub SaveToStream(ByVal i_Stream As Stream)
            StreamSave_GUID(i_Stream, New Guid(DataFormat_TaskResultItems))
            StreamSave_Integer(i_Stream, Count)
-           For I0 As Integer = 0 To Count - 1
-               Dim TaskResultItem As TaskResultItem = Item(I0)
-               TaskResultItem.SaveToStream(i_Stream)
-           Next I0
+           For Index As Integer = 0 To Count - 1
+               Item(Index).SaveToStream(i_Stream)
+           Next Index
 
        End Sub
 

@@ -214,43 +214,43 @@ Public MustInherit Class TaskModuleInterfaceObject
 	ByRef o_IsSystemAdministrator As Boolean, _
 	ByRef o_IsServiceEngineer As Boolean _
 	)
-		Dim UserType As Integer
+		Dim PermissionLevels As Integer
 
 		Host.GetUserInfo( _
 		o_ID, _
 		o_Name, _
 		o_FriendlyName, _
-		UserType _
+		PermissionLevels _
 		)
 
-		' UserType is a bit set and each test gives True for any nonzero result. For example,
-		' UserType 6 makes the user a trainer (6 And 2 = 2) and a system administrator (6 And 4 =
-		' 4), but not a student or service engineer.
-		o_IsStudent = UserType And 1
-		o_IsTrainer = UserType And 2
-		o_IsSystemAdministrator = UserType And 4
-		o_IsServiceEngineer = UserType And 8
+		' PermissionLevels is a bit set and each test gives True for any nonzero result. For
+		' example, 6 makes the user a trainer and a system administrator, but not a student or
+		' service engineer.
+		o_IsStudent = PermissionLevels And UserPermissionLevel.Student
+		o_IsTrainer = PermissionLevels And UserPermissionLevel.Trainer
+		o_IsSystemAdministrator = PermissionLevels And UserPermissionLevel.SystemAdministrator
+		o_IsServiceEngineer = PermissionLevels And UserPermissionLevel.ServiceEngineer
 	End Sub
 
 	Private Sub LoadTaskInfoFromHost()
 		Dim TaskID As Guid
 		m_Host.CurrentTask_GetID(TaskID)
 		Dim TaskTypeID As Guid
-		Dim TaskCreatorID As Guid
-		' Only the task name and description are kept. The type and creator IDs are discarded.
-		m_Host.GetTaskInfo(TaskID, TaskTypeID, m_TaskName, m_TaskDescription, TaskCreatorID)
+		Dim TaskRunnerID As Guid
+		' Only the task name and description are kept. The type and runner IDs are discarded.
+		m_Host.GetTaskInfo(TaskID, TaskTypeID, m_TaskName, m_TaskDescription, TaskRunnerID)
 	End Sub
 
 	Private Sub LoadTaskRecordingInfoFromHost()
 		Dim TaskRecordingID As Guid
 		m_Host.CurrentTaskRecording_GetID(TaskRecordingID)
 		Dim TaskRecordingTypeID As Guid
-		Dim TaskRecordingFlags As UInt32
+		Dim TaskRecordingSize As UInt32
 		Dim TaskRecordingDate As DateTime
 		Dim TaskRecordingDuration As Single
-		' Only the recording name and description are kept. The date, flags and duration are
+		' Only the recording name and description are kept. The date, size and duration are
 		' discarded.
-		m_Host.GetTaskRecordingInfo(TaskRecordingID, TaskRecordingTypeID, m_TaskRecordingName, m_TaskRecordingDescription, TaskRecordingDate, TaskRecordingFlags, TaskRecordingDuration)
+		m_Host.GetTaskRecordingInfo(TaskRecordingID, TaskRecordingTypeID, m_TaskRecordingName, m_TaskRecordingDescription, TaskRecordingDate, TaskRecordingSize, TaskRecordingDuration)
 	End Sub
 #End Region
 
@@ -382,7 +382,7 @@ Public MustInherit Class TaskModuleInterfaceObject
 					Update()
 				' A broadcast skips Update. The input data must be a Stream or the cast throws and
 				' is reported as a command failure.
-				Case (TaskModuleCommand.HandleBroadcast)
+				Case TaskModuleCommand.HandleBroadcast
 					HandleBroadcast(CType(i_InputData, Stream))
 				Case Else
 					Throw New Exception("Task module command " & i_Command.ToString & " not supported.")
@@ -638,8 +638,7 @@ Public MustInherit Class TaskModuleInterfaceObject
 		Dim ItemIndex As Int32
 		' Items are added in index order. An empty collection adds nothing.
 		For ItemIndex = 0 To i_TaskResultItems.Count - 1
-			Dim Item As TaskResultItem = i_TaskResultItems(ItemIndex)
-			AddTaskResultItem(Item)
+			AddTaskResultItem(i_TaskResultItems(ItemIndex))
 		Next
 	End Sub
 
@@ -676,7 +675,7 @@ Public MustInherit Class TaskModuleInterfaceObject
 		m_Host.SetTaskRecordingImage( _
 		TaskRecordingID, _
 		MediaItemFormatID, _
-		CType(Image, Object) _
+		Image _
 		)
 	End Sub
 
@@ -765,54 +764,54 @@ Public MustInherit Class TaskModuleInterfaceObject
 	End Sub
 
 	Public Function HostSupportsSavingTaskResults() As Boolean
-		Dim SupportsItems As Boolean
-		m_Host.GetCapability(TaskModuleHostCapability.SupportsSavingTaskResults, SupportsItems)
-		Return SupportsItems
+		Dim HasCapability As Boolean
+		m_Host.GetCapability(TaskModuleHostCapability.SupportsSavingTaskResults, HasCapability)
+		Return HasCapability
 	End Function
 
 	Public Function HostSupportsCreatingTaskRecordingForCurrentTask() As Boolean
-		Dim SupportsItems As Boolean
+		Dim HasCapability As Boolean
 		m_Host.GetCapability( _
 		TaskModuleHostCapability.SupportsCreatingTaskRecordingForCurrentTask, _
-		SupportsItems _
+		HasCapability _
 		)
-		Return SupportsItems
+		Return HasCapability
 	End Function
 
 	Public Function HostSupportsCreatingUserTasks() As Boolean
-		Dim SupportsItems As Boolean
+		Dim HasCapability As Boolean
 		m_Host.GetCapability( _
 		TaskModuleHostCapability.SupportsCreatingUserTasks, _
-		SupportsItems _
+		HasCapability _
 		)
-		Return SupportsItems
+		Return HasCapability
 	End Function
 
 	Public Function HostSupportsCreatingUserTaskRecordings() As Boolean
-		Dim SupportsItems As Boolean
+		Dim HasCapability As Boolean
 		m_Host.GetCapability( _
 		TaskModuleHostCapability.SupportsCreatingUserTaskRecordings, _
-		SupportsItems _
+		HasCapability _
 		)
-		Return SupportsItems
+		Return HasCapability
 	End Function
 
 	Public Function HostSupportsCreatingUserMediaItems() As Boolean
-		Dim SupportsItems As Boolean
+		Dim HasCapability As Boolean
 		m_Host.GetCapability( _
 		TaskModuleHostCapability.SupportsCreatingUserMediaItems, _
-		SupportsItems _
+		HasCapability _
 		)
-		Return SupportsItems
+		Return HasCapability
 	End Function
 
 	Public Function HasTouchScreen() As Boolean
-		Dim SupportsItems As Boolean
+		Dim HasCapability As Boolean
 		m_Host.GetCapability( _
 		TaskModuleHostCapability.HasTouchScreen, _
-		SupportsItems _
+		HasCapability _
 		)
-		Return SupportsItems
+		Return HasCapability
 	End Function
 
 	Public Function GetUserDataFolderName() As String
