@@ -26,8 +26,8 @@ Public Class TestTool
             m_Host.GetHostDisplayInfo(XPos, YPos, Width, Height, WindowHandle)
 
             Select Case i_TaskModuleCommand
-                ' Only command 9 is handled; any other value throws.
-                Case 9
+                ' Only RunTool is handled; any other value throws.
+                Case TaskModuleCommand.RunTool
                     Dim hostColor As Integer
                     ' The form that an earlier Go showed is released before a new one takes its place.
                     If m_frmTestTool IsNot Nothing Then m_frmTestTool.Dispose()
