@@ -18,8 +18,8 @@ Public Class Task
             StreamLoad_Guid(i_Stream, l_guidVersion)
             ' The stream starts with a version GUID; only this one version is read, and any other
             ' raises the unrecognized-format error.
-            Select Case l_guidVersion.ToString
-                Case New Guid("{0A236835-F5C5-4E5D-8A93-3B6359439B99}").ToString
+            Select Case l_guidVersion
+                Case New Guid("{0A236835-F5C5-4E5D-8A93-3B6359439B99}")
                     StreamLoad_Integer(i_Stream, RequiredInputValue)
                 Case Else
                     ThrowUnrecognizedDataFormat()

@@ -23,7 +23,7 @@ Public Class TaskCreatorInterfaceObject
         GetHandle = New IntPtr(0)
         If Not (m_Main Is Nothing) Then
             ' Zero while no form exists.
-            GetHandle = New IntPtr(m_Main.Handle.ToInt32)
+            GetHandle = m_Main.Handle
         End If
     End Function
 

@@ -19,11 +19,10 @@ Public Class Task
         Try
             Dim lTypeGUID As Guid
             StreamMethods.StreamLoad_GUID(i_Stream, lTypeGUID)
-            Dim lTypeGUIDString As String = lTypeGUID.ToString
-            Select Case lTypeGUIDString
+            Select Case lTypeGUID
                 ' The leading GUID tags the layout. Only this tag is read; any other throws, and
                 ' the Catch leaves RequiredInputValue at 0.
-                Case New Guid("{0A236835-F5C5-4E5D-8A93-3B6359439B99}").ToString
+                Case New Guid("{0A236835-F5C5-4E5D-8A93-3B6359439B99}")
                     StreamMethods.StreamLoad_Integer(i_Stream, RequiredInputValue)
                 Case Else
                     ThrowUnrecognizedDataFormat()

@@ -35,7 +35,7 @@ Public Class TaskEditorInterfaceObject
         If m_Main IsNot Nothing Then
             ' Reading Handle creates the window handle if it does not exist yet. Without a form, 0
             ' is returned.
-            lIntPtr = New IntPtr(m_Main.Handle.ToInt32)
+            lIntPtr = m_Main.Handle
         End If
         Return lIntPtr
     End Function

@@ -19,7 +19,7 @@ Imports RALVONO.TaskModuleInterfaceObject
         Dim l_Handle As IntPtr = New IntPtr(0)
 
         If Not (m_Main Is Nothing) Then
-            l_Handle = New IntPtr(m_Main.Handle.ToInt32)
+            l_Handle = m_Main.Handle
         End If
 
         Return l_Handle
