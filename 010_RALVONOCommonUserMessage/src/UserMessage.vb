@@ -112,15 +112,12 @@ ByRef o_strMessage As String) As Boolean
         Dim Reference As XmlNode
         Dim Message As XmlNodeList
         Dim ThisParameter As Integer
-        Dim fromxyz As Char
-
-        Dim sbWildcardParameters As StringBuilder = New StringBuilder
 
         Try
             Dim strLocalMessage As String = String.Empty
             ' The child positions must match the order CreateUserMessage writes. A missing child
             ' gives Nothing and ends in P935.
-            Message = (MessageElement.ChildNodes)
+            Message = MessageElement.ChildNodes
             Reference = Message.Item(0)
             Dim xmlNodeParameters As XmlNode = Message.Item(1)
             Dim xmlNodeTextItem As XmlNode = Message.Item(2)
@@ -149,7 +146,6 @@ ByRef o_strMessage As String) As Boolean
 
                 ' get parameter count
                 ' check number of parameters matches number expected by user message
-                Dim parameterLength As Integer = 0
                 Dim parameterNumbers As New List(Of String)
                 ' Each placeholder number counts once, and an escaped "{{" not at all. "File {0} in
                 ' {1}" and "{0} and {1} or {0}" need exactly two parameters.
@@ -157,12 +153,11 @@ ByRef o_strMessage As String) As Boolean
 
                     If Not parameterNumbers.Contains(placeholder.Groups(1).Value) Then
                         parameterNumbers.Add(placeholder.Groups(1).Value)
-                        parameterLength += 1
                     End If
 
                 Next
 
-                If parameterLength <> TextNodes.Length Then
+                If parameterNumbers.Count <> TextNodes.Length Then
 
                     ' User Message Argument Mismatch Exception
 
@@ -254,10 +249,10 @@ ByRef o_strMessage As String) As Boolean
 
     Public Shared Sub AddUserMessageResourceManager(ByVal i_Value As ResourceManager)
 
-        Dim resourceManager1 As ResourceManager
+        Dim l_udtResourceManager As ResourceManager
 
-        For Each resourceManager1 In m_UserMessageResourceManagers
-            If i_Value.BaseName = resourceManager1.BaseName Then
+        For Each l_udtResourceManager In m_UserMessageResourceManagers
+            If i_Value.BaseName = l_udtResourceManager.BaseName Then
                 Return
             End If
         Next
