@@ -1,3 +1,6 @@
+using System;
+using System.Runtime.InteropServices;
+
 namespace RALVONO.TaskModuleInterface
 {
     public enum PresentationType
@@ -10,21 +13,21 @@ namespace RALVONO.TaskModuleInterface
 
 
 
-    [global::System.Runtime.InteropServices.ComImportAttribute()]
-    [global::System.Runtime.InteropServices.GuidAttribute("9B3FF998-82F6-4476-AA38-642999A25E50")]
-    [global::System.Runtime.InteropServices.InterfaceTypeAttribute(global::System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIUnknown)]
-    [global::System.CLSCompliantAttribute(false)]
+    [ComImport]
+    [Guid("9B3FF998-82F6-4476-AA38-642999A25E50")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    [CLSCompliant(false)]
     public interface ITaskModule
     {
-        void SetHost([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object Value);
+        void SetHost([MarshalAs(UnmanagedType.IUnknown)] object Value);
 
-        void GetProcessID([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.U4)] ref uint Handle);
+        void GetProcessID([MarshalAs(UnmanagedType.U4)] ref uint ProcessID);
 
-        void GetHandle([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.U4)] ref uint Handle);
+        void GetHandle([MarshalAs(UnmanagedType.U4)] ref uint Handle);
 
-        void GetPresentationType(ref RALVONO.TaskModuleInterface.PresentationType Value);
+        void GetPresentationType(ref PresentationType Value);
 
-        void Go(RALVONO.TaskModuleInterface.TaskModuleCommand i_Command, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_InputData, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_OutputData);
+        void Go(TaskModuleCommand i_Command, [MarshalAs(UnmanagedType.IUnknown)] object i_InputData, [MarshalAs(UnmanagedType.IUnknown)] object i_OutputData);
 
         void Terminate(bool ForceTerminate);
 

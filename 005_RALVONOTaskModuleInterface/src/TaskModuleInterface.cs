@@ -1,3 +1,7 @@
+using System;
+using System.Runtime.InteropServices;
+using System.Windows.Forms;
+
 namespace RALVONO.TaskModuleInterface
 {
     public enum TaskModuleCommand
@@ -117,97 +121,97 @@ namespace RALVONO.TaskModuleInterface
         Completed = 3
     }
 
-    [global::System.Runtime.InteropServices.ComImportAttribute()]
-    [global::System.Runtime.InteropServices.InterfaceTypeAttribute(global::System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIUnknown)]
-    [global::System.CLSCompliantAttribute(false)]
-    [global::System.Runtime.InteropServices.GuidAttribute("96BC7416-169C-488A-8789-D1D033E67F51")]
+    [ComImport]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    [CLSCompliant(false)]
+    [Guid("96BC7416-169C-488A-8789-D1D033E67F51")]
     public interface ITaskModuleHost
     {
         void GetErrorString(ref string o_Value);
 
         void RequestTerminate();
 
-        void GetHostDisplayInfo(ref int o_Left, ref int o_Top, ref int o_Width, ref int o_Height, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.U4)] ref uint o_ParentHandle);
+        void GetHostDisplayInfo(ref int o_Left, ref int o_Top, ref int o_Width, ref int o_Height, [MarshalAs(UnmanagedType.U4)] ref uint o_ParentHandle);
 
-        void GetColor(RALVONO.TaskModuleInterface.ColorType i_ColorType, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.U4)] ref int o_Color);
+        void GetColor(ColorType i_ColorType, [MarshalAs(UnmanagedType.U4)] ref int o_Color);
 
-        void GetCapability(RALVONO.TaskModuleInterface.TaskModuleHostCapability i_CapabilityType, ref bool o_Value);
+        void GetCapability(TaskModuleHostCapability i_CapabilityType, ref bool o_Value);
 
-        void Broadcast(RALVONO.TaskModuleInterface.TaskModuleType i_TaskModuleType, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_Stream);
+        void Broadcast(TaskModuleType i_TaskModuleType, [MarshalAs(UnmanagedType.IUnknown)] object i_Stream);
 
-        void GetUserInfo(ref global::System.Guid o_ID, ref string o_FullName, ref string o_FriendlyName, ref int o_PermissionLevels);
+        void GetUserInfo(ref Guid o_ID, ref string o_FullName, ref string o_FriendlyName, ref int o_PermissionLevels);
 
-        void GetTaskList([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskTypes, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskList);
+        void GetTaskList([MarshalAs(UnmanagedType.IUnknown)] object i_TaskTypes, [MarshalAs(UnmanagedType.IUnknown)] object i_TaskList);
 
-        void GetTaskVersionList(global::System.Guid i_TaskID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_Stream);
+        void GetTaskVersionList(Guid i_TaskID, [MarshalAs(UnmanagedType.IUnknown)] object i_Stream);
 
-        void GetTaskRecordingList([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object TaskRecordingTypes, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object TaskRecordingList);
+        void GetTaskRecordingList([MarshalAs(UnmanagedType.IUnknown)] object TaskRecordingTypes, [MarshalAs(UnmanagedType.IUnknown)] object TaskRecordingList);
 
-        void GetTaskInfo(global::System.Guid i_TaskID, ref global::System.Guid o_TaskTypeID, ref string o_Name, ref string o_OptionalDisplayName, ref string o_Description, ref RALVONO.TaskModuleInterface.TaskCaseType o_TaskCaseType, ref global::System.Guid o_TaskRunnerID);
+        void GetTaskInfo(Guid i_TaskID, ref Guid o_TaskTypeID, ref string o_Name, ref string o_OptionalDisplayName, ref string o_Description, ref TaskCaseType o_TaskCaseType, ref Guid o_TaskRunnerID);
 
-        void GetTaskNotePages(global::System.Guid i_TaskID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskNotes);
+        void GetTaskNotePages(Guid i_TaskID, [MarshalAs(UnmanagedType.IUnknown)] object i_TaskNotes);
 
-        void OpenTaskVersion(global::System.Guid i_TaskVersionID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object TaskVersion);
+        void OpenTaskVersion(Guid i_TaskVersionID, [MarshalAs(UnmanagedType.IUnknown)] ref object TaskVersion);
 
-        void GetLastTaskVersionPresent(global::System.Guid i_TaskID, ref bool o_IsPresent);
+        void GetLastTaskVersionPresent(Guid i_TaskID, ref bool o_IsPresent);
 
-        void OpenLastTaskVersion(global::System.Guid i_TaskID, ref global::System.Guid o_TaskVersionID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object TaskVersion);
+        void OpenLastTaskVersion(Guid i_TaskID, ref Guid o_TaskVersionID, [MarshalAs(UnmanagedType.IUnknown)] ref object TaskVersion);
 
-        void CloseTaskVersion(global::System.Guid i_TaskVersionID);
+        void CloseTaskVersion(Guid i_TaskVersionID);
 
-        void CreateUserTask(global::System.Guid i_TaskTypeID, string i_Name, string i_Description, global::System.Guid i_TaskRunnerID, RALVONO.TaskModuleInterface.TaskCaseType i_TaskCaseType, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object Stream, ref global::System.Guid o_TaskID);
+        void CreateUserTask(Guid i_TaskTypeID, string i_Name, string i_Description, Guid i_TaskRunnerID, TaskCaseType i_TaskCaseType, [MarshalAs(UnmanagedType.IUnknown)] object Stream, ref Guid o_TaskID);
 
-        void OpenTaskRecording(global::System.Guid i_TaskRecordingID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object Stream);
+        void OpenTaskRecording(Guid i_TaskRecordingID, [MarshalAs(UnmanagedType.IUnknown)] ref object Stream);
 
-        void CloseTaskRecording(global::System.Guid i_TaskRecordingID);
+        void CloseTaskRecording(Guid i_TaskRecordingID);
 
-        void GetTaskRecordingInfo(global::System.Guid i_TaskRecordingID, ref global::System.Guid o_TaskRecordingTypeID, ref string o_Name, ref string o_Description, ref global::System.DateTime o_TimeStamp, ref uint o_Size, ref float o_Duration);
+        void GetTaskRecordingInfo(Guid i_TaskRecordingID, ref Guid o_TaskRecordingTypeID, ref string o_Name, ref string o_Description, ref DateTime o_TimeStamp, ref uint o_Size, ref float o_Duration);
 
-        void SetTaskRecordingDuration(global::System.Guid i_TaskRecordingID, float i_Duration);
+        void SetTaskRecordingDuration(Guid i_TaskRecordingID, float i_Duration);
 
-        void SetTaskRecordingImage(global::System.Guid i_TaskRecordingID, global::System.Guid i_MediaItemFormatID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object Stream);
+        void SetTaskRecordingImage(Guid i_TaskRecordingID, Guid i_MediaItemFormatID, [MarshalAs(UnmanagedType.IUnknown)] object Stream);
 
-        void CreateUserTaskRecording(global::System.Guid TaskRecordingTypeID, string Name, string Description, ref global::System.Guid TaskRecordingID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object Stream);
+        void CreateUserTaskRecording(Guid TaskRecordingTypeID, string Name, string Description, ref Guid TaskRecordingID, [MarshalAs(UnmanagedType.IUnknown)] ref object Stream);
 
-        void CreateUserMediaItem(string i_Name, string i_Description, global::System.Guid i_MediaItemFormatID, ref global::System.Guid o_MediaItemID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object i_Stream);
+        void CreateUserMediaItem(string i_Name, string i_Description, Guid i_MediaItemFormatID, ref Guid o_MediaItemID, [MarshalAs(UnmanagedType.IUnknown)] ref object i_Stream);
 
-        void CloseMediaItem(global::System.Guid i_MediaItemID);
+        void CloseMediaItem(Guid i_MediaItemID);
 
-        void CurrentTask_GetID(ref global::System.Guid o_TaskID);
+        void CurrentTask_GetID(ref Guid o_TaskID);
 
-        void CurrentTask_GetRunInfo(RALVONO.TaskModuleInterface.TaskRunInfoType i_TaskRunInfoType, ref bool o_Value);
+        void CurrentTask_GetRunInfo(TaskRunInfoType i_TaskRunInfoType, ref bool o_Value);
 
-        void CurrentTask_ChangeType(global::System.Guid i_TaskTypeID);
+        void CurrentTask_ChangeType(Guid i_TaskTypeID);
 
-        void CurrentTask_SetLastVersion([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskVersion);
+        void CurrentTask_SetLastVersion([MarshalAs(UnmanagedType.IUnknown)] object i_TaskVersion);
 
-        void CurrentTask_DeleteVersion(global::System.Guid i_TaskVersionID);
+        void CurrentTask_DeleteVersion(Guid i_TaskVersionID);
 
-        void CurrentTask_SetNewVersion([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskVersion);
+        void CurrentTask_SetNewVersion([MarshalAs(UnmanagedType.IUnknown)] object i_TaskVersion);
 
         void CurrentTask_SetVersionInfo(string i_TaskVersionDescription);
 
-        void CurrentTask_SetCompletionStatus(RALVONO.TaskModuleInterface.TaskCompletionStatus i_Value);
+        void CurrentTask_SetCompletionStatus(TaskCompletionStatus i_Value);
 
-        void CurrentTask_AddResultItem(global::System.Guid i_TypeID, string i_Name, string i_Description, RALVONO.TaskModuleInterface.TaskResultItemDisplayFormat i_DisplayFormat, int i_Precision, string i_Units, RALVONO.TaskModuleInterface.TaskResultItemUnitsBeforeAfter i_UnitsBeforeAfter, RALVONO.TaskModuleInterface.TaskResultItemGoodDirection i_GoodDirection, global::System.Guid i_FormatID, bool i_WasRun, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_Stream);
+        void CurrentTask_AddResultItem(Guid i_TypeID, string i_Name, string i_Description, TaskResultItemDisplayFormat i_DisplayFormat, int i_Precision, string i_Units, TaskResultItemUnitsBeforeAfter i_UnitsBeforeAfter, TaskResultItemGoodDirection i_GoodDirection, Guid i_FormatID, bool i_WasRun, [MarshalAs(UnmanagedType.IUnknown)] object i_Stream);
 
-        void CurrentTask_CreateRecording(global::System.Guid i_TaskRecordingTypeID, ref global::System.Guid o_TaskRecordingID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object i_Stream);
+        void CurrentTask_CreateRecording(Guid i_TaskRecordingTypeID, ref Guid o_TaskRecordingID, [MarshalAs(UnmanagedType.IUnknown)] ref object i_Stream);
 
         void CurrentTask_CheckTaskRunConditions(ref bool o_CanRun);
 
         void CurrentTask_TaskRunCompleted();
 
-        void CurrentTaskResultItems_GetItemsInfo(ref global::System.Guid o_TypeID, ref int o_NumItems);
+        void CurrentTaskResultItems_GetItemsInfo(ref Guid o_TypeID, ref int o_NumItems);
 
-        void CurrentTaskResultItems_GetItem(int i_ItemIndex, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_Stream, ref string o_Text, ref bool o_Highlight);
+        void CurrentTaskResultItems_GetItem(int i_ItemIndex, [MarshalAs(UnmanagedType.IUnknown)] object i_Stream, ref string o_Text, ref bool o_Highlight);
 
-        void CurrentTaskResultItems_SetExportData(int i_ItemIndex, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_Stream);
+        void CurrentTaskResultItems_SetExportData(int i_ItemIndex, [MarshalAs(UnmanagedType.IUnknown)] object i_Stream);
 
-        void CurrentTaskRecording_GetID(ref global::System.Guid o_TaskRecordingID);
+        void CurrentTaskRecording_GetID(ref Guid o_TaskRecordingID);
 
-        void CurrentTaskRecording_ChangeType(global::System.Guid i_TaskRecordingTypeID);
+        void CurrentTaskRecording_ChangeType(Guid i_TaskRecordingTypeID);
 
-        void CurrentTaskRecording_BeginUpdate([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object i_Stream);
+        void CurrentTaskRecording_BeginUpdate([MarshalAs(UnmanagedType.IUnknown)] ref object i_Stream);
 
         void CurrentTaskRecording_EndUpdate();
 
@@ -222,105 +226,105 @@ namespace RALVONO.TaskModuleInterface
         void GetConfigurationInfo(ref string o_Value);
     }
 
-    [global::System.Runtime.InteropServices.ComImportAttribute()]
-    [global::System.Runtime.InteropServices.InterfaceTypeAttribute(global::System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIUnknown)]
-    [global::System.Runtime.InteropServices.GuidAttribute("71AE0B8B-6D36-409D-85D3-3D423F2E69D7")]
-    [global::System.CLSCompliantAttribute(false)]
+    [ComImport]
+    [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    [Guid("71AE0B8B-6D36-409D-85D3-3D423F2E69D7")]
+    [CLSCompliant(false)]
     public interface ITaskModuleHost1
     {
         void GetErrorString(ref string o_Value);
 
-        void SetTerminationReason(RALVONO.TaskModuleInterface.TerminationReason i_Value);
+        void SetTerminationReason(TerminationReason i_Value);
 
         void RequestTerminate();
 
-        void GetHostDisplayInfo(ref int o_Left, ref int o_Top, ref int o_Width, ref int o_Height, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.U4)] ref uint o_ParentHandle);
+        void GetHostDisplayInfo(ref int o_Left, ref int o_Top, ref int o_Width, ref int o_Height, [MarshalAs(UnmanagedType.U4)] ref uint o_ParentHandle);
 
-        void GetColor(RALVONO.TaskModuleInterface.ColorType i_ColorType, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.U4)] ref int o_Color);
+        void GetColor(ColorType i_ColorType, [MarshalAs(UnmanagedType.U4)] ref int o_Color);
 
-        void GetCapability(RALVONO.TaskModuleInterface.TaskModuleHostCapability i_CapabilityType, ref bool o_Value);
+        void GetCapability(TaskModuleHostCapability i_CapabilityType, ref bool o_Value);
 
-        void Broadcast(RALVONO.TaskModuleInterface.TaskModuleType i_TaskModuleType, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_Stream);
+        void Broadcast(TaskModuleType i_TaskModuleType, [MarshalAs(UnmanagedType.IUnknown)] object i_Stream);
 
-        void GetUserInfo(ref global::System.Guid o_ID, ref string o_FullName, ref string o_FriendlyName, ref int o_PermissionLevels);
+        void GetUserInfo(ref Guid o_ID, ref string o_FullName, ref string o_FriendlyName, ref int o_PermissionLevels);
 
-        void GetTaskList([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskTypes, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskList);
+        void GetTaskList([MarshalAs(UnmanagedType.IUnknown)] object i_TaskTypes, [MarshalAs(UnmanagedType.IUnknown)] object i_TaskList);
 
-        void GetTaskVersionList(global::System.Guid i_TaskID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_Stream);
+        void GetTaskVersionList(Guid i_TaskID, [MarshalAs(UnmanagedType.IUnknown)] object i_Stream);
 
-        void GetTaskRecordingList([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object TaskRecordingTypes, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object TaskRecordingList);
+        void GetTaskRecordingList([MarshalAs(UnmanagedType.IUnknown)] object TaskRecordingTypes, [MarshalAs(UnmanagedType.IUnknown)] object TaskRecordingList);
 
-        void GetTaskInfo(global::System.Guid i_TaskID, ref global::System.Guid o_TaskTypeID, ref string o_Name, ref string o_Description, ref global::System.Guid o_TaskRunnerID);
+        void GetTaskInfo(Guid i_TaskID, ref Guid o_TaskTypeID, ref string o_Name, ref string o_Description, ref Guid o_TaskRunnerID);
 
-        void OpenTaskVersion(global::System.Guid i_TaskVersionID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object TaskVersion);
+        void OpenTaskVersion(Guid i_TaskVersionID, [MarshalAs(UnmanagedType.IUnknown)] ref object TaskVersion);
 
-        void GetLastTaskVersionPresent(global::System.Guid i_TaskID, ref bool o_IsPresent);
+        void GetLastTaskVersionPresent(Guid i_TaskID, ref bool o_IsPresent);
 
-        void OpenLastTaskVersion(global::System.Guid i_TaskID, ref global::System.Guid o_TaskVersionID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object TaskVersion);
+        void OpenLastTaskVersion(Guid i_TaskID, ref Guid o_TaskVersionID, [MarshalAs(UnmanagedType.IUnknown)] ref object TaskVersion);
 
-        void CloseTaskVersion(global::System.Guid i_TaskVersionID);
+        void CloseTaskVersion(Guid i_TaskVersionID);
 
-        void CreateUserTask(global::System.Guid i_TaskTypeID, string i_Name, string i_Description, global::System.Guid i_TaskRunnerID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskVersion, bool i_RequiresValidation, bool i_Validated, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskVariants, ref global::System.Guid o_TaskID);
+        void CreateUserTask(Guid i_TaskTypeID, string i_Name, string i_Description, Guid i_TaskRunnerID, [MarshalAs(UnmanagedType.IUnknown)] object i_TaskVersion, bool i_RequiresValidation, bool i_Validated, [MarshalAs(UnmanagedType.IUnknown)] object i_TaskVariants, ref Guid o_TaskID);
 
-        void OpenTaskRecording(global::System.Guid i_TaskRecordingID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object Stream);
+        void OpenTaskRecording(Guid i_TaskRecordingID, [MarshalAs(UnmanagedType.IUnknown)] ref object Stream);
 
-        void CloseTaskRecording(global::System.Guid i_TaskRecordingID);
+        void CloseTaskRecording(Guid i_TaskRecordingID);
 
-        void GetTaskRecordingInfo(global::System.Guid i_TaskRecordingID, ref global::System.Guid o_TaskRecordingTypeID, ref string o_Name, ref string o_Description, ref global::System.DateTime o_TimeStamp, ref uint o_Size, ref float o_Duration);
+        void GetTaskRecordingInfo(Guid i_TaskRecordingID, ref Guid o_TaskRecordingTypeID, ref string o_Name, ref string o_Description, ref DateTime o_TimeStamp, ref uint o_Size, ref float o_Duration);
 
-        void SetTaskRecordingDuration(global::System.Guid i_TaskRecordingID, float i_Duration);
+        void SetTaskRecordingDuration(Guid i_TaskRecordingID, float i_Duration);
 
-        void SetTaskRecordingImage(global::System.Guid i_TaskRecordingID, global::System.Guid i_MediaItemFormatID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object Stream);
+        void SetTaskRecordingImage(Guid i_TaskRecordingID, Guid i_MediaItemFormatID, [MarshalAs(UnmanagedType.IUnknown)] object Stream);
 
-        void CreateUserTaskRecording(global::System.Guid TaskRecordingTypeID, string Name, string Description, ref global::System.Guid TaskRecordingID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object Stream);
+        void CreateUserTaskRecording(Guid TaskRecordingTypeID, string Name, string Description, ref Guid TaskRecordingID, [MarshalAs(UnmanagedType.IUnknown)] ref object Stream);
 
-        void CreateUserMediaItem(string i_Name, string i_Description, global::System.Guid i_MediaItemFormatID, ref global::System.Guid o_MediaItemID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object i_Stream);
+        void CreateUserMediaItem(string i_Name, string i_Description, Guid i_MediaItemFormatID, ref Guid o_MediaItemID, [MarshalAs(UnmanagedType.IUnknown)] ref object i_Stream);
 
-        void CloseMediaItem(global::System.Guid i_MediaItemID);
+        void CloseMediaItem(Guid i_MediaItemID);
 
-        void CurrentTask_GetID(ref global::System.Guid o_TaskID);
+        void CurrentTask_GetID(ref Guid o_TaskID);
 
         void CurrentTask_GetVariant(ref string o_TaskVariantName);
 
-        void CurrentTask_GetRunInfo(RALVONO.TaskModuleInterface.TaskRunInfoType i_TaskRunInfoType, ref bool o_Value);
+        void CurrentTask_GetRunInfo(TaskRunInfoType i_TaskRunInfoType, ref bool o_Value);
 
-        void CurrentTask_GetNotePages([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_NotePages);
+        void CurrentTask_GetNotePages([MarshalAs(UnmanagedType.IUnknown)] object i_NotePages);
 
-        void CurrentTask_ChangeType(global::System.Guid i_TaskTypeID);
+        void CurrentTask_ChangeType(Guid i_TaskTypeID);
 
-        void CurrentTask_SetLastVersion([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskVersion, string i_TaskVersionDescription, bool i_RequiresValidation, bool i_Validated, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskVariants);
+        void CurrentTask_SetLastVersion([MarshalAs(UnmanagedType.IUnknown)] object i_TaskVersion, string i_TaskVersionDescription, bool i_RequiresValidation, bool i_Validated, [MarshalAs(UnmanagedType.IUnknown)] object i_TaskVariants);
 
-        void CurrentTask_SetNewVersion([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskVersion, string i_TaskVersionDescription, bool i_RequiresValidation, bool i_Validated, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_TaskVariants);
+        void CurrentTask_SetNewVersion([MarshalAs(UnmanagedType.IUnknown)] object i_TaskVersion, string i_TaskVersionDescription, bool i_RequiresValidation, bool i_Validated, [MarshalAs(UnmanagedType.IUnknown)] object i_TaskVariants);
 
-        void CurrentTask_DeleteVersion(global::System.Guid i_TaskVersionID);
+        void CurrentTask_DeleteVersion(Guid i_TaskVersionID);
 
-        void CurrentTask_SetCompletionStatus(RALVONO.TaskModuleInterface.TaskCompletionStatus i_Value);
+        void CurrentTask_SetCompletionStatus(TaskCompletionStatus i_Value);
 
-        void CurrentTask_AddResultItem(global::System.Guid i_TypeID, string i_GroupName, string i_Name, string i_Description, RALVONO.TaskModuleInterface.TaskResultItemDisplayFormat i_DisplayFormat, int i_Precision, string i_Units, RALVONO.TaskModuleInterface.TaskResultItemUnitsBeforeAfter i_UnitsBeforeAfter, bool i_IncludeSpace, RALVONO.TaskModuleInterface.TaskResultItemGoodDirection i_GoodDirection, global::System.Guid i_FormatID, bool i_DisplayAtEnd, bool i_WasRun, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_Stream);
+        void CurrentTask_AddResultItem(Guid i_TypeID, string i_GroupName, string i_Name, string i_Description, TaskResultItemDisplayFormat i_DisplayFormat, int i_Precision, string i_Units, TaskResultItemUnitsBeforeAfter i_UnitsBeforeAfter, bool i_IncludeSpace, TaskResultItemGoodDirection i_GoodDirection, Guid i_FormatID, bool i_DisplayAtEnd, bool i_WasRun, [MarshalAs(UnmanagedType.IUnknown)] object i_Stream);
 
-        void CurrentTask_CreateRecording(global::System.Guid i_TaskRecordingTypeID, ref global::System.Guid o_TaskRecordingID, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object i_Stream);
+        void CurrentTask_CreateRecording(Guid i_TaskRecordingTypeID, ref Guid o_TaskRecordingID, [MarshalAs(UnmanagedType.IUnknown)] ref object i_Stream);
 
         void CurrentTask_CheckTaskRunConditions(ref bool o_CanRun);
 
         void CurrentTask_TaskRunCompleted();
 
-        void CurrentTaskResultItems_GetItemsInfo(ref global::System.Guid o_TypeID, ref int o_NumItems);
+        void CurrentTaskResultItems_GetItemsInfo(ref Guid o_TypeID, ref int o_NumItems);
 
-        void CurrentTaskResultItems_GetItem(int i_ItemIndex, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_Stream, ref string o_Text, ref bool o_Highlight);
+        void CurrentTaskResultItems_GetItem(int i_ItemIndex, [MarshalAs(UnmanagedType.IUnknown)] object i_Stream, ref string o_Text, ref bool o_Highlight);
 
-        void CurrentTaskResultItems_SetExportData(int i_ItemIndex, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_Stream);
+        void CurrentTaskResultItems_SetExportData(int i_ItemIndex, [MarshalAs(UnmanagedType.IUnknown)] object i_Stream);
 
-        void CurrentTaskRecording_GetID(ref global::System.Guid o_TaskRecordingID);
+        void CurrentTaskRecording_GetID(ref Guid o_TaskRecordingID);
 
-        void CurrentTaskRecording_ChangeType(global::System.Guid i_TaskRecordingTypeID);
+        void CurrentTaskRecording_ChangeType(Guid i_TaskRecordingTypeID);
 
-        void CurrentTaskRecording_BeginUpdate([global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] ref object i_Stream);
+        void CurrentTaskRecording_BeginUpdate([MarshalAs(UnmanagedType.IUnknown)] ref object i_Stream);
 
         void CurrentTaskRecording_EndUpdate();
 
-        void CurrentTaskRecording_GetResultItemTypeExists(global::System.Guid i_TypeID, ref bool o_Exists);
+        void CurrentTaskRecording_GetResultItemTypeExists(Guid i_TypeID, ref bool o_Exists);
 
-        void CurrentTaskRecording_AddResultItem(global::System.Guid i_TypeID, string i_GroupName, string i_Name, string i_Description, RALVONO.TaskModuleInterface.TaskResultItemDisplayFormat i_DisplayFormat, int i_Precision, string i_Units, RALVONO.TaskModuleInterface.TaskResultItemUnitsBeforeAfter i_UnitsBeforeAfter, bool i_IncludeSpace, RALVONO.TaskModuleInterface.TaskResultItemGoodDirection i_GoodDirection, global::System.Guid i_FormatID, bool i_DisplayAtEnd, bool i_WasRun, [global::System.Runtime.InteropServices.MarshalAsAttribute(global::System.Runtime.InteropServices.UnmanagedType.IUnknown)] object i_Stream);
+        void CurrentTaskRecording_AddResultItem(Guid i_TypeID, string i_GroupName, string i_Name, string i_Description, TaskResultItemDisplayFormat i_DisplayFormat, int i_Precision, string i_Units, TaskResultItemUnitsBeforeAfter i_UnitsBeforeAfter, bool i_IncludeSpace, TaskResultItemGoodDirection i_GoodDirection, Guid i_FormatID, bool i_DisplayAtEnd, bool i_WasRun, [MarshalAs(UnmanagedType.IUnknown)] object i_Stream);
 
         void GetTemporaryFolderName(ref string o_Value);
 
@@ -335,13 +339,13 @@ namespace RALVONO.TaskModuleInterface
 
     public interface ITaskModuleRemoteHost
     {
-        void CreateTaskModule(global::System.Guid i_ClassID, string i_FolderAndFileName, string i_FullTypeName, bool i_IsRegistered, bool i_UseDirectActivation);
+        void CreateTaskModule(Guid i_ClassID, string i_FolderAndFileName, string i_FullTypeName, bool i_IsRegistered, bool i_UseDirectActivation);
 
         void TestConnection();
     }
 
     public interface ITaskModuleRemoteHostable
     {
-        void SetApplicationContext(global::System.Windows.Forms.ApplicationContext AppContext);
+        void SetApplicationContext(ApplicationContext AppContext);
     }
 }
