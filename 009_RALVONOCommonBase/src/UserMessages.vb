@@ -82,18 +82,15 @@ Public Class UserMessages
 		ByRef o_strMessage As String _
 		) As Boolean
 
-		Dim strBuiltMessage As StringBuilder
         Dim strMessage As String
         Dim xmlParameterParentNode As XmlNode = Nothing
-		Dim xmlParameterNode As XmlNode = Nothing
+		Dim xmlReferenceNode As XmlNode = Nothing
         Dim strParameterList() As String
-        Dim nChIndex As Integer
+        Dim nPlaceholderCount As Integer
 		Dim nParamIndex As Integer
 
         Dim xmlChildMessage As XmlElement
         Dim xmlChildMessageNode As XmlNode
-
-        strBuiltMessage = New StringBuilder
 
         Try
             strMessage = String.Empty
@@ -101,7 +98,7 @@ Public Class UserMessages
             ' GetElementsByTagName searches all descendants, so index 0 only finds this element's
             ' own children because they come before the nested Message in the layout
             ' CreateUserMessage writes.
-            xmlParameterNode = i_MessageElement.GetElementsByTagName("Reference")(0)
+            xmlReferenceNode = i_MessageElement.GetElementsByTagName("Reference")(0)
 
             Dim xmlTemplateNode As XmlNode = i_MessageElement.GetElementsByTagName("Template")(0)
             xmlParameterParentNode = i_MessageElement.GetElementsByTagName("Parameters")(0)
@@ -111,7 +108,7 @@ Public Class UserMessages
             Dim strMessageTemplate As String
 			Dim strMessageText As String
             Dim strReference As String
-            strReference = xmlParameterNode.InnerText
+            strReference = xmlReferenceNode.InnerText
 
             ReDim strParameterList(xmlParameterParentNode.ChildNodes.Count - 1)
 
@@ -128,15 +125,15 @@ Public Class UserMessages
                 'Make sure that the placeholders in the message template match the number
                 'of parameters specified. Parameter values could contain carriage-return
                 'characters so do not allow this value to be used in this count.
-                nChIndex = 0
+                nPlaceholderCount = 0
                 ' Only braces in the template are counted, so braces inside parameter values
                 ' cannot skew the check. For example, "{0} of {1}" with one parameter goes to
                 ' P932.
-                For Each chIndex As Char In strMessageTemplate
-                    If chIndex = "{" Then nChIndex = nChIndex + 1
+                For Each chTemplate As Char In strMessageTemplate
+                    If chTemplate = "{" Then nPlaceholderCount = nPlaceholderCount + 1
                 Next
 
-                If (nChIndex <> strParameterList.Length) Then
+                If (nPlaceholderCount <> strParameterList.Length) Then
                     SplitUserMessageTemplate( _
                         BaseUserMessages.P932Format(strReference), _
                         o_strReference, _

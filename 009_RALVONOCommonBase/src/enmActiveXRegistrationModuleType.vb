@@ -4,5 +4,5 @@ Public Enum enmActiveXRegistrationModuleType
     ''' </summary>
     None = 0
     COM = 1
-    [DotNet] = 2
+    DotNet = 2
 End Enum

@@ -297,26 +297,26 @@ Namespace Streams
             End If
         End Sub
 
-        Public Shared Sub StreamLoad_DateTime(ByVal i_Stream As Stream, ByRef i_Value As Date)
+        Public Shared Sub StreamLoad_DateTime(ByVal i_Stream As Stream, ByRef o_Value As Date)
             Dim l_Double As Double
 
             StreamLoad_Double(i_Stream, l_Double)
             If l_Double = 0 Then
-                i_Value = CDate(Nothing)
+                o_Value = CDate(Nothing)
             Else
-                i_Value = Date.FromOADate(l_Double)
+                o_Value = Date.FromOADate(l_Double)
             End If
         End Sub
 
         'Legacy file headers hold a date as a Windows FILETIME (UTC), 0 for no date.
-        Public Shared Sub StreamLoad_DateTime_Legacy(ByVal i_Stream As Stream, ByRef i_Value As Date)
+        Public Shared Sub StreamLoad_DateTime_Legacy(ByVal i_Stream As Stream, ByRef o_Value As Date)
             Dim l_FileTime As Long
 
             StreamLoad_Long(i_Stream, l_FileTime)
             If l_FileTime = 0 Then
-                i_Value = CDate(Nothing)
+                o_Value = CDate(Nothing)
             Else
-                i_Value = Date.FromFileTimeUtc(l_FileTime)
+                o_Value = Date.FromFileTimeUtc(l_FileTime)
             End If
         End Sub
 
@@ -450,7 +450,7 @@ Namespace Streams
             End If
 
             If i_SkipFile = True Then
-                '1. Skip File.
+                'Skip file.
                 i_Stream.Seek(l_FileLength, SeekOrigin.Current)
             Else
                 'Open / save file.
@@ -652,7 +652,6 @@ Namespace Streams
             Dim l_ActualLength As Integer
             Dim l_BufferLength As Integer
             Dim l_Buffer() As Byte
-            Dim l_Count As Long
 
             If i_Length = 0 Then
                 Exit Sub
@@ -665,7 +664,7 @@ Namespace Streams
             End If
 
             ReDim l_Buffer(l_BufferLength - 1)
-            l_Remaining = i_Length : l_Done = 0 : l_Count = 0
+            l_Remaining = i_Length : l_Done = 0
 
             If i_ToStream Is Nothing Then
                 Throw New ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.E963, "Error copying stream.", ""))
@@ -688,7 +687,6 @@ Namespace Streams
 
                 l_Remaining -= l_BufferLength
                 l_Done += l_BufferLength
-                l_Count += 1
 
                 If Not i_StreamProgress Is Nothing Then
                     i_StreamProgress.Invoke(l_Done)
@@ -733,12 +731,8 @@ Namespace Streams
         Public Shared Function Debug_GetStreamBytesAsString(ByVal i_Stream As Stream) As String
             Dim l_Buffer(7) As Byte
             Dim l_BytesLeft As Integer
-            Dim l_LengthLeft As Long
-            Dim l_Length As Long
 
-            l_Length = i_Stream.Length
-            l_LengthLeft = l_Length - StreamSizeRemaining(i_Stream)
-            l_BytesLeft = CInt(l_Length)
+            l_BytesLeft = CInt(i_Stream.Length)
 
             RewindStream(i_Stream)
 
