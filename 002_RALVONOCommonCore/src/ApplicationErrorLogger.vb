@@ -40,8 +40,8 @@ Public Class ApplicationErrorLogger
 
                     Call Common.CreateApplicationEventMessage( _
                         EventLogEntryType.Error, _
-                        1, _
-                        3003, _
+                        Constants.cvApplicationEventLogCategorySystem, _
+                        Constants.cvApplicationEventLogSystemFatalError, _
                         TypeName(i_exException), _
                         i_exException.Message, _
                         i_exException.Source, _
@@ -57,7 +57,7 @@ Public Class ApplicationErrorLogger
                     oSqlException = CType(i_exException, SqlClient.SqlException)
                     Select Case oSqlException.Number
                         ' SQL error number -2 is a timeout and is logged as a warning. Every other
-                        ' number is logged as an error, with category 2 and event 3004.
+                        ' number is logged as an error, in the SQL category as a SQL operation event.
                         Case SQLSERVER_ERROR_TIMEOUT
                             oEventLogEntryType = EventLogEntryType.Warning
                             sEventMessage = UserMessages.CreateUserMessage( _
@@ -74,8 +74,8 @@ Public Class ApplicationErrorLogger
 
                     Call Common.CreateApplicationEventMessage( _
                         oEventLogEntryType, _
-                        2, _
-                        3004, _
+                        Constants.cvApplicationEventLogCategorySQL, _
+                        Constants.cvApplicationEventLogSQLOperation, _
                         CStr(oSqlException.Number), _
                         oSqlException.Message, _
                         oSqlException.Source, _
@@ -106,8 +106,8 @@ Public Class ApplicationErrorLogger
 
                     Call Common.CreateApplicationEventMessage( _
                         EventLogEntryType.Error, _
-                        1, _
-                        3003, _
+                        Constants.cvApplicationEventLogCategorySystem, _
+                        Constants.cvApplicationEventLogSystemFatalError, _
                         TypeName(i_exException), _
                         sExceptionMessage, _
                         sExceptionSource, _

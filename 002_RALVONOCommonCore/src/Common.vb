@@ -256,18 +256,16 @@ Partial Public Class Common
             ByVal ParamArray i_astrEventTokens() As String)
 
         Dim lstrMessage As String
-        Dim lobjEventLog As New EventLog
-        Const EVENTLOG_CATEGORY As String = "RALVONO"
 
-        If Not EventLog.SourceExists(EVENTLOG_CATEGORY) Then
-            EventLog.CreateEventSource(EVENTLOG_CATEGORY, "Application")
+        If Not EventLog.SourceExists(Constants.cvApplicationEventLogSource) Then
+            EventLog.CreateEventSource(Constants.cvApplicationEventLogSource, "Application")
         End If
         lstrMessage = FormatEventMessage(CStr(i_EventNumber), i_astrEventTokens)
-        If lstrMessage.Length > 16834 Then
-            lstrMessage = lstrMessage.Substring(0, 16834)
+        If lstrMessage.Length > Constants.cvApplicationEventLogMaxMessageSize Then
+            lstrMessage = lstrMessage.Substring(0, Constants.cvApplicationEventLogMaxMessageSize)
         End If
 
-        EventLog.WriteEntry(EVENTLOG_CATEGORY, lstrMessage, i_enuEventLogType, i_EventNumber, i_EventCategoryType)
+        EventLog.WriteEntry(Constants.cvApplicationEventLogSource, lstrMessage, i_enuEventLogType, i_EventNumber, i_EventCategoryType)
     End Sub
 
     ''' <summary>
@@ -365,7 +363,7 @@ Partial Public Class Common
     Public Shared Sub LockControlUpdate(ByVal Control As Control)
         If m_WindowLockCount = 0 Then
             Control.SuspendLayout()
-            Win32.LockWindowUpdate(New IntPtr(Control.Handle.ToInt32))
+            Win32.LockWindowUpdate(Control.Handle)
         End If
         m_WindowLockCount = m_WindowLockCount + 1
     End Sub
@@ -382,15 +380,12 @@ Partial Public Class Common
     ''' <param name="Control"></param>
     ''' <remarks></remarks>
     Public Shared Function UnlockControlUpdate(ByVal Control As Control) As Boolean
-        Dim NullPtr As IntPtr
-
         If m_WindowLockCount = 0 Then
             Throw New ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.P912))
         Else
             m_WindowLockCount = m_WindowLockCount - 1
             If m_WindowLockCount = 0 Then
-                NullPtr = New IntPtr(0)
-                Win32.LockWindowUpdate(NullPtr)
+                Win32.LockWindowUpdate(IntPtr.Zero)
                 Control.ResumeLayout()
                 Return True
             Else
@@ -510,9 +505,9 @@ Partial Public Class Common
     ''' <returns>Space available on the drive (as string, not to be used in calculations)</returns>
     ''' <remarks></remarks>
     Public Shared Function GetFreeSpace(ByVal Drive As String) As String
-        Dim reslFree As Long, reslTotal As Long, reslUsed As Long, reslRet As Long
+        Dim reslFree As Long, reslTotal As Long, reslAvailable As Long, reslRet As Long
 
-        reslRet = Win32.GetDiskFreeSpaceEx(Drive, reslUsed, reslTotal, reslFree)
+        reslRet = Win32.GetDiskFreeSpaceEx(Drive, reslAvailable, reslTotal, reslFree)
 
         If reslRet > 0 Then
             Return FileSizeToDisplayString(reslFree)
@@ -528,9 +523,9 @@ Partial Public Class Common
     ''' <returns>Total space on the drive (as string, not to be used in calculations)</returns>
     ''' <remarks></remarks>
     Public Shared Function GetTotalSpace(ByVal Drive As String) As String
-        Dim reslFree As Long, reslTotal As Long, reslUsed As Long, reslRet As Long
+        Dim reslFree As Long, reslTotal As Long, reslAvailable As Long, reslRet As Long
 
-        reslRet = Win32.GetDiskFreeSpaceEx(Drive, reslUsed, reslTotal, reslFree)
+        reslRet = Win32.GetDiskFreeSpaceEx(Drive, reslAvailable, reslTotal, reslFree)
 
         If reslRet > 0 Then
             Return FileSizeToDisplayString(reslTotal)
@@ -551,16 +546,16 @@ Partial Public Class Common
             Return String.Format("{0:#,##0}", i_NumBytes) + " bytes"
 
         ElseIf i_NumBytes < 1048576 Then
-            Dim lng As Double = CDbl(i_NumBytes) / 1024
-            Return String.Format("{0:#,##0.0}", lng) + " KB"
+            Dim ldblSize As Double = CDbl(i_NumBytes) / 1024
+            Return String.Format("{0:#,##0.0}", ldblSize) + " KB"
 
         ElseIf i_NumBytes < 1073741824 Then
-            Dim lng As Double = CDbl(i_NumBytes) / 1048576
-            Return String.Format("{0:#,##0.00}", lng) + " MB"
+            Dim ldblSize As Double = CDbl(i_NumBytes) / 1048576
+            Return String.Format("{0:#,##0.00}", ldblSize) + " MB"
 
         Else
-            Dim lng As Double = CDbl(i_NumBytes) / 1073741824
-            Return String.Format("{0:#,##0.00}", lng) + " GB"
+            Dim ldblSize As Double = CDbl(i_NumBytes) / 1073741824
+            Return String.Format("{0:#,##0.00}", ldblSize) + " GB"
         End If
 
         Return ""
@@ -641,7 +636,7 @@ Partial Public Class Common
             ByVal ParamArray i_MessageParameters() As String) As String
 
         Dim lstrMessage As String
-        Dim larrArgs2 As String()
+        Dim larrArgs As String()
 
         Try
             'Get the message template
@@ -650,17 +645,17 @@ Partial Public Class Common
             'Insert the tokens
             If Not i_MessageParameters Is Nothing Then
                 'Note: the application name and version are placed before the tokens.
-                ReDim larrArgs2(i_MessageParameters.Length)
-                i_MessageParameters.CopyTo(larrArgs2, 1)
+                ReDim larrArgs(i_MessageParameters.Length)
+                i_MessageParameters.CopyTo(larrArgs, 1)
             Else
-                ReDim larrArgs2(0)
+                ReDim larrArgs(0)
             End If
 
             'Add in the name of the executable
-            larrArgs2(0) = GetApplicationExeName() + " v" + GetApplicationVersion()
+            larrArgs(0) = GetApplicationExeName() + " v" + GetApplicationVersion()
 
             ' insert the event tokens into the message also
-            lstrMessage = String.Format(lstrMessage, larrArgs2)
+            lstrMessage = String.Format(lstrMessage, larrArgs)
 
             Return lstrMessage
 
@@ -793,7 +788,6 @@ Partial Public Class Common
     End Function
 
     Public Shared Function GetLocalTimeStampString() As String
-        Dim Now As DateTime = Microsoft.VisualBasic.DateAndTime.Now
         Return DateTimeToTimeStampString(Now)
     End Function
 
@@ -956,7 +950,7 @@ Partial Public Class Common
 
         'Now with just files, unset their readonly flag and delete them
         For Each l_FileInfo In i_FolderInfo.GetFiles()
-            If (CInt(l_FileInfo.Attributes) And 1) > 0 Then 'FileAttributes.ReadOnly
+            If (l_FileInfo.Attributes And FileAttributes.ReadOnly) <> 0 Then
                 l_FileInfo.Attributes = l_FileInfo.Attributes Xor FileAttributes.ReadOnly
             End If
             l_FileInfo.Delete()
@@ -987,7 +981,7 @@ Partial Public Class Common
             Return False
         End If
         For i = 0 To i_Guids.Length - 1
-            If i_ID.ToString = i_Guids(i).ToString Then
+            If i_ID = i_Guids(i) Then
                 Return True
             End If
         Next
@@ -1122,7 +1116,6 @@ Partial Public Class Common
         Dim lintHeightTotal As Integer
         Dim lpnlVControl As Control
         Dim lblnFirst As Boolean
-        Dim lintNumControls As Integer
 
         'Sort the controls by tab index
         SortControlsByTabIndex(i_Panel.Controls)
@@ -1142,7 +1135,6 @@ Partial Public Class Common
 
                     Case ContentAlignment.TopCenter
 
-                        lintNumControls = 0
                         lintWidthTotal = 0
                         lblnFirst = True ' we don't want the first control to have a separator
                         For Each lpnlVControl In i_Panel.Controls
@@ -1154,7 +1146,6 @@ Partial Public Class Common
                                 End If
 
                                 lintWidthTotal += lpnlVControl.Width
-                                lintNumControls += 1
                             End If
                         Next
 
@@ -1202,7 +1193,6 @@ Partial Public Class Common
 
                     Case ContentAlignment.BottomCenter
 
-                        lintNumControls = 0
                         lintWidthTotal = 0
                         lblnFirst = True ' we don't want the first control to have a separator
                         For Each lpnlVControl In i_Panel.Controls
@@ -1214,7 +1204,6 @@ Partial Public Class Common
                                 End If
 
                                 lintWidthTotal += lpnlVControl.Width
-                                lintNumControls += 1
                             End If
                         Next
 
