@@ -53,22 +53,16 @@ Public Class ActiveXRegistration
     Public Overloads Shared Sub Register(ByVal i_FileName As String, _
                            ByVal i_ModuleType As enmActiveXRegistrationModuleType)
 
-        Try
-            Select Case i_ModuleType
-                Case enmActiveXRegistrationModuleType.COM
-                    If Path.GetExtension(i_FileName).ToLower = ".dll" Then
-                        RegisterDLL(i_FileName)
-                    Else
-                        RegisterEXE(i_FileName)
-                    End If
-                Case enmActiveXRegistrationModuleType.DotNet
-                    RegisterAssemblyWithShell(i_FileName)
-            End Select
-        Catch ex As Exception
-            Throw ex
-        Finally
-
-        End Try
+        Select Case i_ModuleType
+            Case enmActiveXRegistrationModuleType.COM
+                If Path.GetExtension(i_FileName).ToLower = ".dll" Then
+                    RegisterDLL(i_FileName)
+                Else
+                    RegisterEXE(i_FileName)
+                End If
+            Case enmActiveXRegistrationModuleType.DotNet
+                RegisterAssemblyWithShell(i_FileName)
+        End Select
 
     End Sub
 
@@ -208,19 +202,19 @@ Public Class ActiveXRegistration
         Dim threadhandle As Integer
         Dim threadid As Integer
         Dim threadresult As Boolean
-        Dim processaddress As Integer
-        Dim processid As Integer
-        Dim processresult As Integer
-        Dim tempname As String
+        Dim procaddress As Integer
+        Dim libraryhandle As Integer
+        Dim exitcode As Integer
+        Dim functionname As String
         Dim SecAttr As Base.Win32.SECURITY_ATTRIBUTES
 
         Try
 
             ''LoadLibrary
-            processid = LoadLibrary(i_FileName)
+            libraryhandle = LoadLibrary(i_FileName)
 
             ''Expect non-zero library handle if successful
-            If processid = 0 Then
+            If libraryhandle = 0 Then
                 Throw New ApplicationException( _
                     Base.UserMessages.CreateUserMessage( _
                         Base.BaseUserMessages.E925, _
@@ -232,9 +226,9 @@ Public Class ActiveXRegistration
             Select Case i_RegFunction
 
                 Case REGISTER_FUNCTIONS.DllRegisterServer
-                    tempname = "DllRegisterServer"
-                    processaddress = GetProcAddress(processid, tempname)
-                    If processaddress = 0 Then
+                    functionname = "DllRegisterServer"
+                    procaddress = GetProcAddress(libraryhandle, functionname)
+                    If procaddress = 0 Then
                         Throw New ApplicationException( _
                             "DllRegisterServer not found in library '" & i_FileName & "'.")
                     End If
@@ -243,9 +237,9 @@ Public Class ActiveXRegistration
                     ' The export is looked up by this exact spelling, with a lowercase "r".
                     ' GetProcAddress matches names case-sensitively, so the spelling of the enum
                     ' member does not matter here.
-                    tempname = "DllUnregisterServer"
-                    processaddress = GetProcAddress(processid, tempname)
-                    If processaddress = 0 Then
+                    functionname = "DllUnregisterServer"
+                    procaddress = GetProcAddress(libraryhandle, functionname)
+                    If procaddress = 0 Then
                         Throw New ApplicationException( _
                             "DllUnregisterServer not found in library '" & i_FileName & "'.")
                     End If
@@ -261,7 +255,7 @@ Public Class ActiveXRegistration
             End Select
 
             ''create thread - specifying address of dll function to be executed
-            threadhandle = CreateThread(SecAttr, 0, processaddress, 0, 0, threadid)
+            threadhandle = CreateThread(SecAttr, 0, procaddress, 0, 0, threadid)
 
             If threadhandle = 0 Then
                 Throw New ApplicationException( _
@@ -281,10 +275,10 @@ Public Class ActiveXRegistration
                 ''not sure if thread will terminate if routine aborted
 
                 ''get atomic return code of thread's execution
-                GetExitCodeThread(threadhandle, processresult)
+                GetExitCodeThread(threadhandle, exitcode)
 
                 ''end the worker thread that has not finished
-                TerminateThread(threadhandle, processresult)
+                TerminateThread(threadhandle, exitcode)
 
                 Throw New ApplicationException( _
                     "Timeout waiting for library '" & i_FileName & "'.")
@@ -292,18 +286,18 @@ Public Class ActiveXRegistration
             End If
 
             ''the routine returns S_OK (0) as the thread's exit code when it succeeds
-            GetExitCodeThread(threadhandle, processresult)
-            If Not processresult = 0 Then
+            GetExitCodeThread(threadhandle, exitcode)
+            If Not exitcode = 0 Then
                 Throw New ApplicationException( _
-                    tempname & " failed in library '" & i_FileName & "': " & _
-                    Win32.CommonHResults.HResultToString(processresult))
+                    functionname & " failed in library '" & i_FileName & "': " & _
+                    Win32.CommonHResults.HResultToString(exitcode))
             End If
 
         Finally
             ' Both zero checks skip handles that were never obtained, because an earlier step
             ' threw before they were set.
             If Not threadhandle = 0 Then CloseHandle(threadhandle)
-            If Not processid = 0 Then FreeLibrary(processid)
+            If Not libraryhandle = 0 Then FreeLibrary(libraryhandle)
         End Try
 
     End Sub

@@ -113,7 +113,7 @@ Public Class DataAccessManager
 #Region "Properties"
     ''' ************************************************************************
     ''' <summary>
-    ''' Return true if this date access manager is executing a transaction.
+    ''' Return true if this data access manager is executing a transaction.
     ''' </summary>
     ''' <value></value>
     ''' <returns></returns>
@@ -129,7 +129,7 @@ Public Class DataAccessManager
 
     ''' ************************************************************************
     ''' <summary>
-    ''' Optional object that will be passsed to the progress event as a 
+    ''' Optional object that will be passed to the progress event as a 
     ''' parameter.
     ''' </summary>
     ''' <value></value>
@@ -270,7 +270,7 @@ Public Class DataAccessManager
         Catch
             ' if the commitFunction is failed, we should rollback 
             ' because there is not enough memory or problem in defFilePath
-            ' The file transaction manager will be in eestricted mode after a failed
+            ' The file transaction manager will be in restricted mode after a failed
             ' commit. A rollback must be done using the RollbackTransaction method. Therefore,
             ' as the commit failed, the call to commit must be rolled back
             m_TransactionCount = 1
@@ -365,12 +365,6 @@ Public Class DataAccessManager
             ' A query with no rows still returns a table, with its columns but no rows.
             DBCA.Fill(ExecuteReadQuery)
 
-        Catch se As SqlException
-            Throw se
-
-        Catch ex As Exception
-            Throw ex
-
         Finally
             ' close connection if it was opened explicitly in this function.
             If blnCloseConnection Then
@@ -416,10 +410,6 @@ Public Class DataAccessManager
             ' return no row count.
             ExecuteWriteQuery = cmd.ExecuteNonQuery()
             cmd = Nothing
-        Catch srdex As SqlException
-            Throw srdex
-        Catch Ex As Exception
-            Throw Ex
         Finally
             ' close connection if it was opened explicitly in this function.
             If blnCloseConnection Then

@@ -554,7 +554,7 @@ Namespace FileTransactionManagement
         m_CurrentActionIndex = l_Index
         l_Action = CType(m_Items(l_Index), FileTransactionAction)
         ' Avoid speed calculation error by notifying minimum time period elapsed
-        ' beging at this event notification
+        ' beginning at this event notification
         ActionProgress(0, l_Action.ProgressMessage, False)
         l_Action.Process(AddressOf ActionProgress)
 
@@ -591,7 +591,6 @@ Namespace FileTransactionManagement
     Private Sub CommitActions()
 
       Dim l_Index As Integer
-      Dim l_Ex As Exception
 
       ' Commit runs only once every queued action has been processed.
       If m_NumItemsDone <> m_Items.Count Then
@@ -603,8 +602,7 @@ Namespace FileTransactionManagement
           CType(m_Items(l_Index), FileTransactionAction).Commit()
         Next
       Catch ex As Exception
-        l_Ex = ex
-        Throw New ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.E917, l_Ex))
+        Throw New ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.E917, ex))
       Finally
         ' The queue is cleared even if a commit step fails. Later commits are then skipped, and
         ' their temp files stay.
@@ -616,7 +614,6 @@ Namespace FileTransactionManagement
     Private Sub RollbackActions()
 
       Dim l_Index As Integer
-      Dim l_Ex As Exception
 
       Try
         ' Reverse order undoes later steps first. For example, a copied file is deleted before the
@@ -626,8 +623,7 @@ Namespace FileTransactionManagement
           CType(m_Items(l_Index), FileTransactionAction).Rollback()
         Next
       Catch ex As Exception
-        l_Ex = ex
-        Throw New ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.E916, l_Ex))
+        Throw New ApplicationException(UserMessages.CreateUserMessage(BaseUserMessages.E916, ex))
       Finally
         ' Cleared even when a rollback step fails, so the remaining steps are not undone.
         Clear()
