@@ -20,7 +20,7 @@ Public Class Common
 
     Public Shared Function MilliSecondsBetween(ByVal i_StartTime As DateTime, ByVal i_EndTime As DateTime) As Integer
         ' The Double quotient is rounded on return: 25,000 ticks is 2.5 ms and returns 2.
-        Return CType(i_EndTime.Ticks - i_StartTime.Ticks, Double) / TimeSpan.TicksPerMillisecond
+        Return (i_EndTime.Ticks - i_StartTime.Ticks) / TimeSpan.TicksPerMillisecond
     End Function
 
     Public Shared Function Clamp(ByVal i_Value As Integer, ByVal i_MinValue As Integer, ByVal i_MaxValue As Integer) As Integer

@@ -12,7 +12,7 @@ Public Class CommonProcessing
     Public Shared Function MilliSecondsBetween(ByVal i_StartTime As DateTime, ByVal i_EndTime As DateTime) As Integer
         ' A tick is 100 ns, so 10,000 ticks make a millisecond: 25,000,000 ticks gives 2500. The
         ' quotient is rounded to the nearest Integer, not truncated.
-        Return (i_EndTime.Ticks - i_StartTime.Ticks) / (1000 * 10)
+        Return (i_EndTime.Ticks - i_StartTime.Ticks) / TimeSpan.TicksPerMillisecond
     End Function
     Public Shared Function Clamp(ByVal i_Value As Integer, ByVal i_MinValue As Integer, ByVal i_MaxValue As Integer) As Integer
         ' If the minimum exceeds the maximum, the maximum wins.

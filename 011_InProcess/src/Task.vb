@@ -26,11 +26,9 @@ Public Class Task
         Try
             StreamLoad_GUID(i_Stream, l_TaskGUID)
 
-            Dim l_TypeString As String = CStr(l_TaskGUID.ToString)
-            ' The GUIDs are compared by their string forms.
-            Select Case l_TypeString
+            Select Case l_TaskGUID
 
-                Case (New Guid("{0A236835-F5C5-4E5D-8A93-3B6359439B99}")).ToString()
+                Case New Guid("{0A236835-F5C5-4E5D-8A93-3B6359439B99}")
                     StreamLoad_Integer(i_Stream, RequiredInputValue)
                 Case Else
                     ThrowUnrecognizedDataFormat()

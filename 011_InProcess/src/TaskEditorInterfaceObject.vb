@@ -18,12 +18,11 @@ Public Class TaskEditorInterfaceObject
     End Sub
 
     Protected Overrides Function GetHandle() As IntPtr
-        ' Returns 0 while no dialog exists. Convert.ToUInt32 throws if the handle value is outside
-        ' the UInt32 range.
-        Dim l_Retval As UInteger = Convert.ToUInt32(0)
+        ' Returns 0 while no dialog exists.
+        Dim l_Retval As IntPtr = IntPtr.Zero
 
         If m_Dialog IsNot Nothing Then
-            l_Retval = Convert.ToUInt32(m_Dialog.Handle.ToInt64())
+            l_Retval = m_Dialog.Handle
 
         End If
         Return l_Retval

@@ -145,13 +145,13 @@ Public Class TaskRecording
 
         ' Writing starts at the current position, but reading always rewinds to position 0. A
         ' recording written after other data will not load.
-        RALVONO.Common.Base.Streams.StreamMethods.StreamSave_GUID(TaskRecordingStream, Me.TaskRecordingFormat)
+        StreamSave_GUID(TaskRecordingStream, Me.TaskRecordingFormat)
 
         ' Save space for the task length.
         m_StreamPosition_BeginTask = GetStreamPosition(TaskRecordingStream)
         ' Placeholder that is patched once the task size is known. The stream must therefore be
         ' seekable.
-        RALVONO.Common.Base.Streams.StreamMethods.StreamSave_Integer(TaskRecordingStream, 0)
+        StreamSave_Integer(TaskRecordingStream, 0)
 
         ' Save the task to the stream.
         i_Task.SaveToStream(TaskRecordingStream)
@@ -164,12 +164,12 @@ Public Class TaskRecording
         ' the task ends at 120, so the length is 100. CInt throws OverflowException past
         ' Int32.MaxValue.
         TaskLength = CInt(PositionAfterTask - m_StreamPosition_BeginTask - 4)
-        RALVONO.Common.Base.Streams.StreamMethods.StreamSave_Integer(TaskRecordingStream, TaskLength)
+        StreamSave_Integer(TaskRecordingStream, TaskLength)
         SetStreamPosition(TaskRecordingStream, PositionAfterTask)
 
         ' Save space for the number of recorded frames.
         m_StreamPosition_BeginTaskRecording = GetStreamPosition(TaskRecordingStream)
-        RALVONO.Common.Base.Streams.StreamMethods.StreamSave_Integer(TaskRecordingStream, 0)
+        StreamSave_Integer(TaskRecordingStream, 0)
 
         ' Set the processor into the recording state...
         m_TaskRecordingState = enmTaskRecordingState.IsRecording
@@ -185,7 +185,7 @@ Public Class TaskRecording
             SetStreamPosition(TaskRecordingStream, m_StreamPosition_BeginTaskRecording)
             ' NumFrames is read here, before the state leaves IsRecording, so it still returns the
             ' count of frames added. Until this line runs, the count slot in the stream holds 0.
-            RALVONO.Common.Base.Streams.StreamMethods.StreamSave_Integer(TaskRecordingStream, Me.NumFrames)
+            StreamSave_Integer(TaskRecordingStream, Me.NumFrames)
         Finally
             TaskRecordingStream.Flush()
         End Try
@@ -196,9 +196,9 @@ Public Class TaskRecording
 
     Public Sub AddFrame(ByVal i_Frame As RunStateFrame)
         Try
-            RALVONO.Common.Base.Streams.StreamMethods.StreamSave_GUID(TaskRecordingStream, TaskRecordingFrameFormat)
-            RALVONO.Common.Base.Streams.StreamMethods.StreamSave_Integer(TaskRecordingStream, i_Frame.FrameTimeInMilliseconds)
-            RALVONO.Common.Base.Streams.StreamMethods.StreamSave_Integer(TaskRecordingStream, i_Frame.EnteredDigit)
+            StreamSave_GUID(TaskRecordingStream, TaskRecordingFrameFormat)
+            StreamSave_Integer(TaskRecordingStream, i_Frame.FrameTimeInMilliseconds)
+            StreamSave_Integer(TaskRecordingStream, i_Frame.EnteredDigit)
 
             m_NextFrameIndex += 1
         Finally
@@ -210,9 +210,9 @@ Public Class TaskRecording
 
     Public Sub SaveFrame(ByVal i_Stream As IO.Stream, ByVal i_Frame As RunStateFrame)
         Try
-            RALVONO.Common.Base.Streams.StreamMethods.StreamSave_GUID(i_Stream, TaskRecordingFrameFormat)
-            RALVONO.Common.Base.Streams.StreamMethods.StreamSave_Integer(i_Stream, i_Frame.FrameTimeInMilliseconds)
-            RALVONO.Common.Base.Streams.StreamMethods.StreamSave_Integer(i_Stream, i_Frame.EnteredDigit)
+            StreamSave_GUID(i_Stream, TaskRecordingFrameFormat)
+            StreamSave_Integer(i_Stream, i_Frame.FrameTimeInMilliseconds)
+            StreamSave_Integer(i_Stream, i_Frame.EnteredDigit)
         Finally
             i_Stream.Flush()
         End Try
@@ -246,7 +246,7 @@ Public Class TaskRecording
             Dim StreamFormat As Guid
             StreamLoad_GUID(TaskRecordingStream, StreamFormat)
 
-            If (StreamFormat.ToString() = TaskRecordingFormat.ToString()) Then
+            If (StreamFormat = TaskRecordingFormat) Then
                 m_StreamPosition_BeginTask = GetStreamPosition(TaskRecordingStream)
 
                 Dim BytesInTask As Int32
@@ -296,7 +296,7 @@ Public Class TaskRecording
             Dim StreamFormat As Guid
             StreamLoad_GUID(TaskRecordingStream, StreamFormat)
 
-            If (StreamFormat.ToString() = TaskRecordingFrameFormat.ToString()) Then
+            If (StreamFormat = TaskRecordingFrameFormat) Then
                 StreamLoad_Integer(TaskRecordingStream, o_Frame.FrameTimeInMilliseconds)
                 StreamLoad_Integer(TaskRecordingStream, o_Frame.EnteredDigit)
 
@@ -323,13 +323,13 @@ Public Class TaskRecording
         End If
 
         ' Frame offset from the count slot. Example: index 2 is at begin + 4 + 48.
-        SetStreamPosition(TaskRecordingStream, Me.m_StreamPosition_BeginTaskRecording + 4 + i_Index * 24)
+        SetStreamPosition(TaskRecordingStream, Me.m_StreamPosition_BeginTaskRecording + 4 + i_Index * Me.LengthOfFrameInStream)
 
         Try
             Dim StreamFormat As Guid
             StreamLoad_GUID(TaskRecordingStream, StreamFormat)
 
-            If (StreamFormat.ToString() = TaskRecordingFrameFormat.ToString()) Then
+            If (StreamFormat = TaskRecordingFrameFormat) Then
                 StreamLoad_Integer(TaskRecordingStream, o_Frame.FrameTimeInMilliseconds)
                 StreamLoad_Integer(TaskRecordingStream, o_Frame.EnteredDigit)
             Else

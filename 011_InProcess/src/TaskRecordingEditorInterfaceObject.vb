@@ -32,12 +32,10 @@ Public Class TaskRecordingEditorInterfaceObject
     Protected Overrides Function GetHandle() As IntPtr
 
         ' Zero means no dialog exists yet.
-        Dim Handle As UInteger = Convert.ToUInt32(0)
+        Dim Handle As IntPtr = IntPtr.Zero
 
         If m_Dialog IsNot Nothing Then
-            ' Convert.ToUInt32 throws OverflowException if the handle value does not fit in 32
-            ' bits.
-            Handle = Convert.ToUInt32(m_Dialog.Handle.ToInt64())
+            Handle = m_Dialog.Handle
         End If
 
         Return Handle
@@ -101,7 +99,7 @@ Public Class TaskRecordingEditorInterfaceObject
 
 	'------------------------------------------------------------
 	Protected Overrides Sub LoadTaskRecordingFromStream(ByVal i_TaskRecordingID As Guid, _
-														ByVal o_Stream As System.IO.Stream)
+														ByVal i_Stream As System.IO.Stream)
 
 		m_Dialog.ClearTaskRecording()
 
@@ -109,7 +107,7 @@ Public Class TaskRecordingEditorInterfaceObject
 		' Finally restores the cursor even when loading throws.
 		Try
 
-			m_Dialog.LoadTaskRecordingFromStream(o_Stream)
+			m_Dialog.LoadTaskRecordingFromStream(i_Stream)
 
 		Finally
 

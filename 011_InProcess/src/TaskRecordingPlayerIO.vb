@@ -31,10 +31,10 @@ Public Class TaskRecordingPlayerInterfaceObject
     Protected Overrides Function GetHandle() As IntPtr
 
         ' Stays zero until the dialog is created.
-        Dim Handle As UInteger = Convert.ToUInt32(0)
+        Dim Handle As IntPtr = IntPtr.Zero
 
         If Not m_Dialog Is Nothing Then
-            Handle = Convert.ToUInt32(m_Dialog.Handle.ToInt64())
+            Handle = m_Dialog.Handle
         End If
 
         Return Handle
@@ -91,7 +91,7 @@ Public Class TaskRecordingPlayerInterfaceObject
 
     '------------------------------------------------------------
     Protected Overrides Sub LoadTaskRecordingFromStream(ByVal i_TaskRecordingID As Guid, _
-                                                        ByVal o_Stream As System.IO.Stream)
+                                                        ByVal i_Stream As System.IO.Stream)
 
         ' The old recording is cleared before the new stream is read.
         m_Dialog.ClearTaskRecording()
@@ -99,7 +99,7 @@ Public Class TaskRecordingPlayerInterfaceObject
         RALVONO.Common.Core.Common.SetBusyCursor()
         Try
 
-            m_Dialog.LoadTaskRecordingFromStream(o_Stream)
+            m_Dialog.LoadTaskRecordingFromStream(i_Stream)
 
         Finally
 

@@ -57,8 +57,8 @@ Public Class TaskResult
 
 			' Only this format Guid is read. A new layout needs a new Guid here and in
 			' SaveToStream.
-			Select Case formatID.ToString()
-				Case New System.Guid("{C04B2024-2A83-4F21-AB06-7937638BAE90}").ToString()
+			Select Case formatID
+				Case New System.Guid("{C04B2024-2A83-4F21-AB06-7937638BAE90}")
 
 					StreamLoad_GUID(i_Stream, Me.TypeID)
 					StreamLoad_Stream(i_Stream, Me.Stream)
@@ -70,7 +70,7 @@ Public Class TaskResult
 
         Catch Ex As Exception
             Clear()
-            Throw (Ex)
+            Throw Ex
         End Try
 
 	End Sub

@@ -16,7 +16,7 @@ Public Class TaskResultItemViewerInterfaceObject
         Dim l_Handle As IntPtr = New IntPtr(0)
 
         If (m_Control IsNot Nothing) Then
-            l_Handle = New IntPtr(m_Control.Handle.ToInt32)
+            l_Handle = m_Control.Handle
         End If
 
         Return l_Handle
@@ -55,11 +55,11 @@ Public Class TaskResultItemViewerInterfaceObject
 
         l_ResultStream = New MemoryStream()
 
-        Dim l_ResultType As String
-        Dim l_Processed As Boolean
-        Dim l_ItemID As Guid
+        Dim l_ResultText As String
+        Dim l_Highlight As Boolean
+        Dim l_ResultTypeID As Guid
 
-        CurrentTaskResultItems_GetItemsInfo(l_ItemID, l_ResultCount)
+        CurrentTaskResultItems_GetItemsInfo(l_ResultTypeID, l_ResultCount)
 
         ' Requires the control from CreateTaskModuleIfNotCreated; clearing first keeps a repeated
         ' start from duplicating results.
@@ -68,11 +68,11 @@ Public Class TaskResultItemViewerInterfaceObject
         m_Control.BackgroundColor = GetColor(ColorType.Background)
 
         For l_Index As Integer = 0 To l_ResultCount - 1
-            CurrentTaskResultItems_GetItem(l_Index, l_ResultStream, l_ResultType, l_Processed)
+            CurrentTaskResultItems_GetItem(l_Index, l_ResultStream, l_ResultText, l_Highlight)
             ' One stream is reused for every item, so it is rewound after each fill to let
             ' AddTaskResult read from the start.
             RewindStream(l_ResultStream)
-            m_Control.AddTaskResult(l_ResultStream, l_ResultType, l_Processed)
+            m_Control.AddTaskResult(l_ResultStream, l_ResultText, l_Highlight)
         Next
 
         m_Control.Show()

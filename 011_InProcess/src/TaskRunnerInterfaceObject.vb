@@ -10,10 +10,6 @@ Imports RALVONO.Common.Base.Streams
 <Guid("7E64E276-34A2-4E4A-8F5B-E543E44B6395"), ComVisible(True)> Public Class TaskRunnerInterfaceObject
     Inherits TaskModuleInterfaceObject
 
-	' all TaskResultTypeIDs that the Task Meta Information sends
-	Dim TaskResultTypeID As Guid
-	Dim TimeTakenResultTypeID As Guid
-
 #Region "Private Members"
 
 	Private m_Dialog As frmTaskRunner
@@ -26,10 +22,10 @@ Imports RALVONO.Common.Base.Streams
 	'------------------------------------------------------------
 	Protected Overrides Function GetHandle() As IntPtr
 
-		Dim Handle As UInteger = Convert.ToUInt32(0)
+		Dim Handle As IntPtr = IntPtr.Zero
 
 		If m_Dialog IsNot Nothing Then
-			Handle = Convert.ToUInt32(m_Dialog.Handle.ToInt64())
+			Handle = m_Dialog.Handle
 		End If
 
 		Return Handle

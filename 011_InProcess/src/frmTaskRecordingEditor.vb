@@ -115,11 +115,7 @@ Public Class frmTaskRecordingEditor
 
         GetPage()
 
-        If GetIntegerFromString(m_FrameNumberString, m_FrameNumber) Then
-            Return True
-        Else
-            Return False
-        End If
+        Return GetIntegerFromString(m_FrameNumberString, m_FrameNumber)
 
     End Function
     Private Sub SaveRecording()
@@ -128,21 +124,21 @@ Public Class frmTaskRecordingEditor
 
         SetBusyCursor()
 
-        Dim FileStream As Stream
+        Dim RecordingStream As Stream
         Dim RecordingLength As Integer
 
         Try
             ' this stream will be Written to by this function
-            FileStream = InterfaceObject.BeginCurrentTaskRecordingUpdate()
+            RecordingStream = InterfaceObject.BeginCurrentTaskRecordingUpdate()
 
             ' The Finally ends the update even when the write fails, before the outer handler
             ' clears memory.
             Try
                 ' write the new task recording
-                TaskRecording.SaveEditedTaskRecording(FileStream, RecordingLength)
+                TaskRecording.SaveEditedTaskRecording(RecordingStream, RecordingLength)
 
                 ' Release the reference to the old stream
-                FileStream = Nothing
+                RecordingStream = Nothing
 
                 ' clean out the memory stream so the new task recording can be further edited before being saved.
                 TaskRecording.Clear()
@@ -163,10 +159,10 @@ Public Class frmTaskRecordingEditor
             End Try
 
             ' Open the newly saved task recording, ready for editing
-            FileStream = InterfaceObject.OpenCurrentTaskRecording()
+            RecordingStream = InterfaceObject.OpenCurrentTaskRecording()
 
             ' Prepare the task recording for playback or editing. i.e. Open the Header and Table of Contents
-            TaskRecording.PrepareToPlayOrEdit(FileStream)
+            TaskRecording.PrepareToPlayOrEdit(RecordingStream)
             ' task recording at this point:
             ' Memory: contains a task recording with only header and ToC
             ' disk: has editing task recording

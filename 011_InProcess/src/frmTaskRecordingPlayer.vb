@@ -150,7 +150,7 @@ Public Class frmTaskRecordingPlayer
         Dim l_TaskRecordingStream As IO.Stream
         Dim l_DisplayName As String
         Dim l_Description As String
-        Dim l_ObjectID As Guid
+        Dim l_TaskID As Guid
 
         Try
             l_DisplayName = "Created from recording '" & InterfaceObject.TaskRecordingName & "'"
@@ -163,7 +163,7 @@ Public Class frmTaskRecordingPlayer
             ' rather than from the end just written.
             RewindStream(l_TaskRecordingStream)
 
-            InterfaceObject.CreateUserTask(GlobalConstants.TaskTypeID, l_DisplayName, l_Description, GlobalConstants.TaskRunnerTaskModuleID, l_TaskRecordingStream, False, False, Nothing, l_ObjectID)
+            InterfaceObject.CreateUserTask(GlobalConstants.TaskTypeID, l_DisplayName, l_Description, GlobalConstants.TaskRunnerTaskModuleID, l_TaskRecordingStream, False, False, Nothing, l_TaskID)
             DisplayCustomMessageBox("Information", "Task created.")
 
         Finally
@@ -364,10 +364,8 @@ Public Class frmTaskRecordingPlayer
     Private Sub Engine_Go(ByVal i_DisplayFrame As TaskRecordingFrameDisplayData)
         Dim l_Stop As Boolean
         Dim l_RequiresButtonStateChangingOn As Boolean
-        Dim l_RequiresButtonStateChangingOff As Boolean
 
         l_RequiresButtonStateChangingOn = True
-        l_RequiresButtonStateChangingOff = True
 
         If Engine_InitializePlayback(i_DisplayFrame) Then
             Try

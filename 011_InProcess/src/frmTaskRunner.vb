@@ -73,7 +73,7 @@ Public Class frmTaskRunner
 
         If (m_RunState.EnteredDigit = Me.Task.RequiredInputValue) Then
             m_TaskCompletionStatus = TaskModuleInterface.TaskCompletionStatus.Completed
-            ' Close raises FormClosing, so EndTask sends StatusCorrect to the host.
+            ' Close raises FormClosing, so EndTask sends Completed to the host.
             Close()
         Else
             DisplayCustomMessageBox("Information", "Incorrect guess.")
@@ -88,11 +88,9 @@ Public Class frmTaskRunner
 
     Private Sub GetPage()
 
-        Dim l_Now As Date = Now
-
         ' Elapsed time since m_StartTime, not since the previous guess. The last frame's value
         ' becomes the recording duration.
-        m_RunState.FrameTimeInMilliseconds = MilliSecondsBetween(m_StartTime, l_Now)
+        m_RunState.FrameTimeInMilliseconds = MilliSecondsBetween(m_StartTime, Now)
 
         m_RunState.EnteredDigit = CInt(Me.ctlEnteredValue.Text)
 
@@ -109,7 +107,7 @@ Public Class frmTaskRunner
     End Sub
 
     Private Sub InitializeTaskRun()
-        ' The status stays incorrect unless a guess matches, so Cancel reports incorrect.
+        ' The status stays Started unless a guess matches, so Cancel reports Started.
         m_TaskCompletionStatus = TaskModuleInterface.TaskCompletionStatus.Started
         m_NumAttempts = 0
         m_StartTime = Now
