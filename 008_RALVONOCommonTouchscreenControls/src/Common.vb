@@ -63,13 +63,13 @@ Public Shared Function DisplayUserMessage(ByVal i_xmlMessageText As String, Opti
 	' The icon follows the reference only, even when a title is passed. Any other letter leaves
 	' picIcon at MessageBoxIcon.None.
 	If l_strTmpMsgRef.StartsWith("E") Then
-		' Use default with message refererence starting with "E")
+		' Use default with message reference starting with "E")
 		picIcon = MessageBoxIcon.Error
 	ElseIf l_strTmpMsgRef.StartsWith("I") Then
-		' Use default with message refererence starting with "I"
+		' Use default with message reference starting with "I"
 		picIcon = MessageBoxIcon.Information
 	ElseIf l_strTmpMsgRef.StartsWith("Q") Then
-		' Use default with message refererence starting with "Q"
+		' Use default with message reference starting with "Q"
 		picIcon = MessageBoxIcon.Question
 	ElseIf l_strTmpMsgRef.StartsWith("P") Then
 		' use default for program error (treat as error)
@@ -82,16 +82,16 @@ Public Shared Function DisplayUserMessage(ByVal i_xmlMessageText As String, Opti
 		' If no buttons are passed and the letter is unknown, enmButton keeps its default value.
 		enmButton = i_MessageBoxButtons
 	ElseIf l_strTmpMsgRef.StartsWith("E") Then
-		'Use default for message refererence starting with "E"
+		'Use default for message reference starting with "E"
 		enmButton = enmMessageBoxButtons.OK
 	ElseIf l_strTmpMsgRef.StartsWith("I") Then
-		'Use default with message refererence starting with "I"
+		'Use default with message reference starting with "I"
 		enmButton = enmMessageBoxButtons.OK
 	ElseIf l_strTmpMsgRef.StartsWith("Q") Then
-		'Use default with message refererence starting with "Q"
+		'Use default with message reference starting with "Q"
 		enmButton = enmMessageBoxButtons.Yes_No
 	ElseIf l_strTmpMsgRef.StartsWith("P") Then
-		'Use default with message refererence starting with "P"
+		'Use default with message reference starting with "P"
 		enmButton = enmMessageBoxButtons.OK
 	End If
 

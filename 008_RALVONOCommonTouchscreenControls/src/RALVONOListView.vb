@@ -425,7 +425,7 @@ Public Class RALVONOListView
         Dim cur_col As Integer
         Dim iLoopCount As Integer
 
-        Dim iValue As Integer = 0
+        Dim iWidthsAssigned As Integer = 0
         For iLoopCount = 0 To Columns.Count - 1
             ralvonoColumn = CType(Columns(iLoopCount), RALVONOColumnHeader)
             If ralvonoColumn.WidthBehaviour = RALVONOColumnHeader.enmRALVONOListViewColumnWidthBehaviour.cwbFixed Then
@@ -463,11 +463,11 @@ Public Class RALVONOListView
                     aWidths(iLoopCount) = System.Math.Max(CInt(aFactors(iLoopCount) * iAreaAvailable), cMINWIDTH)
                     ' need to be careful here - there might be rounding errors, so we'll fix those
                     ' in the last column
-                    iValue = iValue + aWidths(iLoopCount)
+                    iWidthsAssigned = iWidthsAssigned + aWidths(iLoopCount)
                 Else
                     ' The last variable column takes the remainder, absorbing the rounding of
                     ' the others, so the total matches the available space.
-                    aWidths(iLoopCount) = System.Math.Max(iAreaAvailable - iValue, cMINWIDTH)
+                    aWidths(iLoopCount) = System.Math.Max(iAreaAvailable - iWidthsAssigned, cMINWIDTH)
                 End If
 
             Next
@@ -494,17 +494,13 @@ Public Class RALVONOListView
         ' pass would queue another one. It waits until the window exists.
         If IsHandleCreated AndAlso (m_FirstLayout Or (Not (Me.Width = m_PrevWidth)) Or (Not (Me.Height = m_PrevHeight))) Then
 
-            Dim pHandle As IntPtr
             m_FirstLayout = False
             m_PrevWidth = Me.Width
             m_PrevHeight = Me.Height
 
-            pHandle = Me.Handle
-            Dim aIPointer As New IntPtr(pHandle.ToInt32)
-
             ' Posted instead of calling ResizeColumns directly, so the resize runs after this
             ' layout pass returns.
-            Win32.PostMessage(aIPointer, ResizeColumnsMessage, 0, 0)
+            Win32.PostMessage(Me.Handle, ResizeColumnsMessage, 0, 0)
         End If
     End Sub
 
@@ -809,13 +805,10 @@ Public Class RALVONOListView
 
     Private Sub RALVONOListView_ColumnWidthChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnWidthChangedEventArgs) Handles Me.ColumnWidthChanged
 
-        Dim pHandle As IntPtr = Me.Handle
-        Dim aIPointer As New IntPtr(pHandle.ToInt32)
-
         ' This gets posted in case the ListView state is changed during a Paint event.
         ' (Dangerous in .NET to call things like Invalidate during OnPaint).  However, posting
         ' is fine in most cases.
-        Win32.PostMessage(aIPointer, ResizeColumnsMessage, 0, 0)
+        Win32.PostMessage(Me.Handle, ResizeColumnsMessage, 0, 0)
     End Sub
 
     Private Sub RALVONOListView_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged

@@ -228,7 +228,6 @@ Public Class RALVONOProgressBar
         End Get
         Set(ByVal Value As System.Int32)
             ' if value is less than min or greater than max, assign the appropriate one
-            Dim lastVal As Integer = val
             If Value < min Then
                 val = min
             ElseIf Value > max Then
