@@ -30,9 +30,9 @@ Public Class frmMain
         End Set
     End Property
 
-    Private ReadOnly Property m_IsHosted() As Boolean
+    Private ReadOnly Property IsHosted() As Boolean
         Get
-            m_IsHosted = Not (m_InterfaceObject Is Nothing)
+            IsHosted = Not (m_InterfaceObject Is Nothing)
         End Get
     End Property
 
@@ -102,7 +102,7 @@ Public Class frmMain
 
     Friend Sub Terminate()
         m_TerminateCalled = True
-        ' Clearing the interface object also makes m_IsHosted false, so the Close below is not
+        ' Clearing the interface object also makes IsHosted false, so the Close below is not
         ' cancelled.
         m_Task = Nothing
         m_InterfaceObject = Nothing
@@ -111,7 +111,7 @@ Public Class frmMain
 
     Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         ' If the form is hosted, close is processed differently
-        If Me.m_IsHosted And Not m_TerminateCalled Then
+        If Me.IsHosted And Not m_TerminateCalled Then
             RaiseEvent RequestTerminate()
             e.Cancel = True
         Else

@@ -34,7 +34,7 @@ Public Class frmMain
         End Set
     End Property
 
-    Private ReadOnly Property m_IsHosted() As Boolean
+    Private ReadOnly Property IsHosted() As Boolean
         Get
             Return Not (m_InterfaceObject Is Nothing)
         End Get
@@ -106,7 +106,7 @@ Public Class frmMain
         m_SaveNotNeeded = True
 
         ' While hosted, the window stays open, and the host decides whether to call Terminate.
-        If m_IsHosted And Not (m_TerminateCalled) Then
+        If IsHosted And Not (m_TerminateCalled) Then
             'Let's not actually close.  Let's still let them configure.
             'We'll tell the host that the close button was pressed so they can decide what to do.
             RaiseEvent RequestTerminate()

@@ -22,7 +22,7 @@ Public Class frmMain
         End Set
     End Property
 
-    Private ReadOnly Property m_IsHosted() As Boolean
+    Private ReadOnly Property IsHosted() As Boolean
         Get
             Return Not (m_InterfaceObject Is Nothing)
         End Get
@@ -46,7 +46,7 @@ Public Class frmMain
     Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' While hosted, a user close is cancelled and handed to the host instead. The form only
         ' closes once the host calls Terminate. Run on its own, it closes normally.
-        If (m_IsHosted) And (Not m_TerminateCalled) Then
+        If (IsHosted) And (Not m_TerminateCalled) Then
             RaiseEvent RequestTerminate()
             e.Cancel = True
         End If
