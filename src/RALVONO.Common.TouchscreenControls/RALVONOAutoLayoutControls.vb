@@ -1877,7 +1877,7 @@ Public Class RALVONOAutoLayoutControls
     ''' Clicking the panel background or the label clicks the check box, so the whole row acts as
     ''' one touch target.
     ''' </summary>
-    Private Sub RALVONOAutoLayoutRadioButtonPanel_Click(ByVal i_Sender As Object, ByVal i_EventArgs As System.EventArgs) Handles Me.Click, Label.Click
+    Private Sub RALVONOAutoLayoutLeftCheckBoxPanel_Click(ByVal i_Sender As Object, ByVal i_EventArgs As System.EventArgs) Handles Me.Click, Label.Click
       Me.CheckBox.DoClick()
     End Sub
 
@@ -1966,7 +1966,7 @@ Public Class RALVONOAutoLayoutControls
       Me.CheckBox.Left = Me.Label.Width + 3
     End Sub
 
-    Private Sub RALVONOAutoLayoutRadioButtonPanel_Click(ByVal i_Sender As Object, ByVal i_EventArgs As System.EventArgs) Handles Me.Click, Label.Click
+    Private Sub RALVONOAutoLayoutRightCheckBoxPanel_Click(ByVal i_Sender As Object, ByVal i_EventArgs As System.EventArgs) Handles Me.Click, Label.Click
       Me.CheckBox.DoClick()
     End Sub
 

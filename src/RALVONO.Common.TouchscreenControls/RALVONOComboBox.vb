@@ -344,7 +344,7 @@ Public Class RALVONOComboBox
         m_BrushesValid = True
     End Sub
 
-    Private Sub cboStandard_DrawItem(ByVal Sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles Me.DrawItem
+    Private Sub RALVONOComboBox_DrawItem(ByVal Sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles Me.DrawItem
         Dim l_StringFormat As New StringFormat
         Dim l_Brush As System.Drawing.Brush
         Dim l_ForeColor As System.Drawing.Brush

@@ -133,7 +133,7 @@ Public Class RALVONOListBox
         m_BrushesValid = True
     End Sub
 
-    Private Sub cboStandard_DrawItem(ByVal Sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles Me.DrawItem
+    Private Sub RALVONOListBox_DrawItem(ByVal Sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles Me.DrawItem
 
         Dim sf As New StringFormat
 

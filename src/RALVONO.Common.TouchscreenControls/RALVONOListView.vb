@@ -504,7 +504,7 @@ Public Class RALVONOListView
         End If
     End Sub
 
-    Private Sub lstListView_ColumnClick(ByVal Sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles Me.ColumnClick
+    Private Sub RALVONOListView_ColumnClick(ByVal Sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles Me.ColumnClick
 
         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
         Try

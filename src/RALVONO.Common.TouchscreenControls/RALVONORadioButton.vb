@@ -106,7 +106,7 @@ Public Class RALVONORadioButton
     ''' <summary>
     ''' Keeps the image in step when Enabled changes.
     ''' </summary>
-    Private Sub RALVONOCheckBox_EnabledChanged(ByVal Sender As Object, ByVal e As System.EventArgs) Handles MyBase.EnabledChanged
+    Private Sub RALVONORadioButton_EnabledChanged(ByVal Sender As Object, ByVal e As System.EventArgs) Handles MyBase.EnabledChanged
         ' Something has changed the state of Enabled, so ...
         SetImage()
     End Sub
